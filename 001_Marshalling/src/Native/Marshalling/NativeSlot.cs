@@ -1,0 +1,29 @@
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using Microsoft.VisualC;
+
+namespace Native.Marshalling
+{
+	/// <summary>
+	/// Fixed at four bytes; members take raw pointers, so callers must keep the slot's memory
+	/// pinned.
+	/// </summary>
+	[StructLayout(LayoutKind.Sequential, Size = 4)]
+	[MiscellaneousBits(64)]
+	[NativeCppClass]
+	[DebugInfoInPDB]
+	internal struct NativeSlot
+	{
+		[SpecialName]
+		public unsafe static void CopyFrom(NativeSlot* target, NativeSlot* source)
+		{
+			Module1.qs(target, source);
+		}
+
+		[SpecialName]
+		public unsafe static void Release(NativeSlot* target)
+		{
+			Module1.qx(target);
+		}
+	}
+}

@@ -1,0 +1,187 @@
+Partial Class ExcelJSV82007Ribon
+    Inherits Microsoft.Office.Tools.Ribbon.OfficeRibbon
+
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Public Sub New(ByVal container As System.ComponentModel.IContainer)
+        MyClass.New()
+
+        'Windows フォーム デザイナー サポートに必要です。
+        If (container IsNot Nothing) Then
+            container.Add(Me)
+        End If
+
+    End Sub
+
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Public Sub New()
+        MyBase.New()
+
+        'この呼び出しは、Windows フォーム デザイナーで必要です。
+        InitializeComponent()
+
+    End Sub
+
+    'コンポーネントをクリーンアップする際にコンポーネント一覧をクリーンアップするためオーバーライドします。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Windows フォーム デザイナーで必要です。
+    Private components As System.ComponentModel.IContainer
+
+    'メモ: 以下のプロシージャは Windows フォーム デザイナーで必要です。
+    'Windows フォーム デザイナーを使用して変更できます。  
+    'コード エディターを使って変更しないでください。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.Tab1 = New Microsoft.Office.Tools.Ribbon.RibbonTab
+        Me.COMJSVRAddin = New Microsoft.Office.Tools.Ribbon.RibbonGroup
+        Me.ButtonGroup1 = New Microsoft.Office.Tools.Ribbon.RibbonButtonGroup
+        Me.JUMPEXITEBTN = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.TransMethodBtn = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.BSRSelBtn = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.TranslateBtn = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.RefReibunBTN = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.EnvSettingBTN_New = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.HelpMenu = New Microsoft.Office.Tools.Ribbon.RibbonMenu
+        Me.ExciteHelpBTN = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.VerInfoBTN = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.TransStateBTN = New Microsoft.Office.Tools.Ribbon.RibbonButton
+        Me.Tab1.SuspendLayout()
+        Me.COMJSVRAddin.SuspendLayout()
+        Me.ButtonGroup1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'Tab1
+        '
+        Me.Tab1.ControlId.ControlIdType = Microsoft.Office.Tools.Ribbon.RibbonControlIdType.Mso
+        Me.Tab1.Groups.Add(Me.COMJSVRAddin)
+        Me.Tab1.Label = "TabAddIns"
+        Me.Tab1.Name = "Tab1"
+        '
+        'COMJSVRAddin
+        '
+        Me.COMJSVRAddin.Items.Add(Me.ButtonGroup1)
+        Me.COMJSVRAddin.Items.Add(Me.HelpMenu)
+        Me.COMJSVRAddin.Label = "Office Biz"
+        Me.COMJSVRAddin.Name = "COMJSVRAddin"
+        '
+        'ButtonGroup1
+        '
+        Me.ButtonGroup1.Items.Add(Me.JUMPEXITEBTN)
+        Me.ButtonGroup1.Items.Add(Me.TransMethodBtn)
+        Me.ButtonGroup1.Items.Add(Me.BSRSelBtn)
+        Me.ButtonGroup1.Items.Add(Me.TranslateBtn)
+        Me.ButtonGroup1.Items.Add(Me.RefReibunBTN)
+        Me.ButtonGroup1.Items.Add(Me.EnvSettingBTN_New)
+        Me.ButtonGroup1.Name = "ButtonGroup1"
+        '
+        'JUMPEXITEBTN
+        '
+        Me.JUMPEXITEBTN.Image = My.Resources.Resources.ExOf16
+        Me.JUMPEXITEBTN.Label = "Button1"
+        Me.JUMPEXITEBTN.Name = "JUMPEXITEBTN"
+        Me.JUMPEXITEBTN.ScreenTip = "エキサイト翻訳サイトへジャンプします"
+        Me.JUMPEXITEBTN.ShowImage = True
+        Me.JUMPEXITEBTN.ShowLabel = False
+        '
+        'TransMethodBtn
+        '
+        Me.TransMethodBtn.Label = "韓国語→日本語"
+        Me.TransMethodBtn.Name = "TransMethodBtn"
+        Me.TransMethodBtn.ScreenTip = "翻訳言語の指定"
+        Me.TransMethodBtn.SuperTip = "翻訳言語を指定します"
+        '
+        'BSRSelBtn
+        '
+        Me.BSRSelBtn.Label = "ブック翻訳"
+        Me.BSRSelBtn.Name = "BSRSelBtn"
+        Me.BSRSelBtn.ScreenTip = "翻訳の種類の指定"
+        Me.BSRSelBtn.SuperTip = "ブック翻訳，シート翻訳，範囲指定翻訳の中から指定します"
+        '
+        'TranslateBtn
+        '
+        Me.TranslateBtn.Label = "翻訳"
+        Me.TranslateBtn.Name = "TranslateBtn"
+        Me.TranslateBtn.ScreenTip = "翻訳"
+        Me.TranslateBtn.SuperTip = "翻訳を実行します"
+        '
+        'RefReibunBTN
+        '
+        Me.RefReibunBTN.Label = "文例参照"
+        Me.RefReibunBTN.Name = "RefReibunBTN"
+        Me.RefReibunBTN.ScreenTip = "文例参照"
+        Me.RefReibunBTN.SuperTip = "文例参照を起動します"
+        '
+        'EnvSettingBTN_New
+        '
+        Me.EnvSettingBTN_New.Image = My.Resources.Resources.btnCfg
+        Me.EnvSettingBTN_New.Label = "設定"
+        Me.EnvSettingBTN_New.Name = "EnvSettingBTN_New"
+        Me.EnvSettingBTN_New.ScreenTip = "設定"
+        Me.EnvSettingBTN_New.ShowImage = True
+        Me.EnvSettingBTN_New.ShowLabel = False
+        Me.EnvSettingBTN_New.SuperTip = "翻訳時の動作を設定します"
+        '
+        'HelpMenu
+        '
+        Me.HelpMenu.Items.Add(Me.ExciteHelpBTN)
+        Me.HelpMenu.Items.Add(Me.VerInfoBTN)
+        Me.HelpMenu.Items.Add(Me.TransStateBTN)
+        Me.HelpMenu.Label = "ヘルプ"
+        Me.HelpMenu.Name = "HelpMenu"
+        '
+        'ExciteHelpBTN
+        '
+        Me.ExciteHelpBTN.Label = "ヘルプ"
+        Me.ExciteHelpBTN.Name = "ExciteHelpBTN"
+        Me.ExciteHelpBTN.ShowImage = True
+        '
+        'VerInfoBTN
+        '
+        Me.VerInfoBTN.Label = "バージョン情報"
+        Me.VerInfoBTN.Name = "VerInfoBTN"
+        Me.VerInfoBTN.ShowImage = True
+        '
+        'TransStateBTN
+        '
+        Me.TransStateBTN.Label = "ご利用状況"
+        Me.TransStateBTN.Name = "TransStateBTN"
+        Me.TransStateBTN.ShowImage = True
+        '
+        'ExcelJSV82007Ribon
+        '
+        Me.Name = "ExcelJSV82007Ribon"
+        Me.RibbonType = "Microsoft.Excel.Workbook"
+        Me.Tabs.Add(Me.Tab1)
+        Me.Tab1.ResumeLayout(False)
+        Me.Tab1.PerformLayout()
+        Me.COMJSVRAddin.ResumeLayout(False)
+        Me.COMJSVRAddin.PerformLayout()
+        Me.ButtonGroup1.ResumeLayout(False)
+        Me.ButtonGroup1.PerformLayout()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Friend WithEvents Tab1 As Microsoft.Office.Tools.Ribbon.RibbonTab
+    Friend WithEvents COMJSVRAddin As Microsoft.Office.Tools.Ribbon.RibbonGroup
+    Friend WithEvents EnvSettingBTN_New As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents TransMethodBtn As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents BSRSelBtn As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents TranslateBtn As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents ButtonGroup1 As Microsoft.Office.Tools.Ribbon.RibbonButtonGroup
+    Friend WithEvents JUMPEXITEBTN As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents RefReibunBTN As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents ExciteHelpBTN As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents VerInfoBTN As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents TransStateBTN As Microsoft.Office.Tools.Ribbon.RibbonButton
+    Friend WithEvents HelpMenu As Microsoft.Office.Tools.Ribbon.RibbonMenu
+End Class
