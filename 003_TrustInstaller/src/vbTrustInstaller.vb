@@ -9,6 +9,7 @@ Imports Microsoft.VisualStudio.Tools.Office.Runtime.Security
 ''' Adds or removes one entry in the user's VSTO inclusion list for the add-in's deployment
 ''' manifest, so the add-in loads without a trust prompt.
 ''' </summary>
+<RunInstaller(True)> _
 Public Class vbTrustInstaller
     Inherits Installer
     '' デフォルト設定用
@@ -138,5 +139,16 @@ Public Class vbTrustInstaller
         '' 企業パスを登録したと同じ名称で、[信頼する発行元]に登録してある場所を見つけて消す。
         '' 全ての名称を消す。
         UserInclusionList.Remove(uriManifest)
+    End Sub
+
+    '' インストーラーから渡されたパラメーターで登録・解除する
+    Public Overrides Sub Install(ByVal stateSaver As IDictionary)
+        MyBase.Install(stateSaver)
+        Office_Reg_setting(Context.Parameters("swWEP"), Context.Parameters("strInstPath"), Context.Parameters("strVsto"))
+    End Sub
+
+    Public Overrides Sub Uninstall(ByVal savedState As IDictionary)
+        MyBase.Uninstall(savedState)
+        Office_Reg_Delete(Context.Parameters("strInstPath"), Context.Parameters("strVsto"))
     End Sub
 End Class
