@@ -3,80 +3,39 @@
 ' Registers the engine stand-in with the add-in's own libExciteTrans.so, creates the stand-in
 ' Application (the type of ThisAddIn's Application) and opens the document in it, starts the
 ' add-in, loads its ribbon, prints the controls, clicks each named control (printing them again),
-' closes the ribbon, shuts the add-in down and prints every open document.
+' closes the ribbon, shuts the add-in down and prints every open document. Tests drive an add-in
+' through the same steps with Session.
 Imports System.IO
 Imports System.Reflection
 Imports Microsoft.Office.Tools
 Imports Microsoft.Office.Tools.Ribbon
 
 Module OfficeHost
-    Private Const Any As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-
     <STAThread>
     Function Main(args() As String) As Integer
         If args.Length < 2 Then
             Console.Error.WriteLine("usage: OfficeHost <add-in assembly> <document> [control ...]")
             Return 2
         End If
-        Dim addInFile As String = Path.GetFullPath(args(0))
-        ExciteEngine.Engine.Register(Path.GetDirectoryName(addInFile))
-        Dim types() As Type = Assembly.LoadFrom(addInFile).GetTypes()
-
-        Dim addIn As AddIn = Create(types, GetType(AddIn))
-        Dim member As MemberInfo = addIn.GetType().GetMember("Application", Any)(0)
-        Dim app As Object
-        If TypeOf member Is FieldInfo Then
-            app = Activator.CreateInstance(DirectCast(member, FieldInfo).FieldType)
-            app.OpenFile(Path.GetFullPath(args(1)))
-            DirectCast(member, FieldInfo).SetValue(addIn, app)
-        Else
-            app = Activator.CreateInstance(DirectCast(member, PropertyInfo).PropertyType)
-            app.OpenFile(Path.GetFullPath(args(1)))
-            DirectCast(member, PropertyInfo).SetValue(addIn, app)
-        End If
-        addIn.OnStartup()
-
-        Dim ribbon As OfficeRibbon = Create(types, GetType(OfficeRibbon))
-        ribbon.OnLoad()
-        PrintControls(ribbon)
+        Dim session As New Session(args(0), args(1))
+        session.Ribbon.OnLoad()
+        PrintControls(session)
         For Each name As String In args.Skip(2)
-            Dim button As RibbonButton = Controls(ribbon).OfType(Of RibbonButton)().FirstOrDefault(Function(b) b.Name = name)
-            If button Is Nothing Then
+            If session.Button(name) Is Nothing Then
                 Console.WriteLine("(no button named " & name & ")")
                 Continue For
             End If
             Console.WriteLine("click " & name)
-            button.PerformClick()
-            PrintControls(ribbon)
+            session.Click(name)
+            PrintControls(session)
         Next
-        ribbon.OnClose()
-        addIn.OnShutdown()
-        Console.WriteLine(app.ToText())
+        session.Close()
+        Console.WriteLine(session.App.ToText())
         Return 0
     End Function
 
-    Private Function Create(types() As Type, base As Type) As Object
-        Return Activator.CreateInstance(types.First(Function(t) base.IsAssignableFrom(t) AndAlso Not t.IsAbstract), True)
-    End Function
-
-    Private Function Controls(ribbon As OfficeRibbon) As IEnumerable(Of RibbonControl)
-        Dim all As New List(Of RibbonControl)
-        Dim walk As Action(Of RibbonControl) =
-            Sub(c)
-                all.Add(c)
-                If TypeOf c Is RibbonGroup Then
-                    For Each item As RibbonControl In DirectCast(c, RibbonGroup).Items : walk(item) : Next
-                End If
-            End Sub
-        For Each tab As RibbonTab In ribbon.Tabs
-            all.Add(tab)
-            For Each group As RibbonGroup In tab.Groups : walk(group) : Next
-        Next
-        Return all
-    End Function
-
-    Private Sub PrintControls(ribbon As OfficeRibbon)
-        For Each c As RibbonControl In Controls(ribbon)
+    Private Sub PrintControls(session As Session)
+        For Each c As RibbonControl In session.Controls()
             Dim line As String = c.Name & ": " & c.Label
             If TypeOf c Is RibbonButton Then
                 Dim b As RibbonButton = c
@@ -87,3 +46,73 @@ Module OfficeHost
         Next
     End Sub
 End Module
+
+''' <summary>One add-in in the host: the stand-in Application with the document open, the started
+''' ThisAddIn and its ribbon (created, not yet loaded).</summary>
+Public Class Session
+    Public ReadOnly App As Object
+    Public ReadOnly AddIn As AddIn
+    Public ReadOnly Ribbon As OfficeRibbon
+
+    Public Sub New(addInFile As String, document As String)
+        addInFile = Path.GetFullPath(addInFile)
+        Dim folder As String = Path.GetDirectoryName(addInFile)
+        ExciteEngine.Engine.Register(folder)
+        ' As Office does for an add-in, its own folder serves the assemblies it names, whatever
+        ' version the name asks for.
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+            Function(sender, e)
+                Dim file As String = Path.Combine(folder, New AssemblyName(e.Name).Name & ".dll")
+                Return If(IO.File.Exists(file), Assembly.LoadFrom(file), Nothing)
+            End Function
+        Dim types() As Type = Assembly.LoadFrom(addInFile).GetTypes()
+        AddIn = Create(types, GetType(AddIn))
+        Dim member As MemberInfo = AddIn.GetType().GetMember("Application", BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)(0)
+        If TypeOf member Is FieldInfo Then
+            App = Activator.CreateInstance(DirectCast(member, FieldInfo).FieldType)
+            App.OpenFile(Path.GetFullPath(document))
+            DirectCast(member, FieldInfo).SetValue(AddIn, App)
+        Else
+            App = Activator.CreateInstance(DirectCast(member, PropertyInfo).PropertyType)
+            App.OpenFile(Path.GetFullPath(document))
+            DirectCast(member, PropertyInfo).SetValue(AddIn, App)
+        End If
+        AddIn.OnStartup()
+        Ribbon = Create(types, GetType(OfficeRibbon))
+    End Sub
+
+    Private Shared Function Create(types() As Type, base As Type) As Object
+        Return Activator.CreateInstance(types.First(Function(t) base.IsAssignableFrom(t) AndAlso Not t.IsAbstract), True)
+    End Function
+
+    ''' <summary>The ribbon's tabs, groups and controls, in the order Office shows them.</summary>
+    Public Function Controls() As List(Of RibbonControl)
+        Dim all As New List(Of RibbonControl)
+        Dim walk As Action(Of RibbonControl) =
+            Sub(c)
+                all.Add(c)
+                If TypeOf c Is RibbonGroup Then
+                    For Each item As RibbonControl In DirectCast(c, RibbonGroup).Items : walk(item) : Next
+                End If
+            End Sub
+        For Each tab As RibbonTab In Ribbon.Tabs
+            all.Add(tab)
+            For Each group As RibbonGroup In tab.Groups : walk(group) : Next
+        Next
+        Return all
+    End Function
+
+    Public Function Button(name As String) As RibbonButton
+        Return Controls().OfType(Of RibbonButton)().FirstOrDefault(Function(b) b.Name = name)
+    End Function
+
+    Public Sub Click(name As String)
+        Button(name).PerformClick()
+    End Sub
+
+    ''' <summary>Closes the ribbon and shuts the add-in down, as Office does on exit.</summary>
+    Public Sub Close()
+        Ribbon.OnClose()
+        AddIn.OnShutdown()
+    End Sub
+End Class
