@@ -623,10 +623,7 @@ ExitMain:
                 wkRange = oWord.Selection.Range
                 FN_Count = oWord.Selection.Footnotes.Count
                 EN_Count = oWord.Selection.Endnotes.Count
-                ' FEC_Count starts at zero here, and ATFECStartEnd only ever sets it to zero. So
-                ' the comment branches (FEC_Select 1, 3, 4 and 7) are never taken; only 2, 5 and 6
-                ' occur.
-                FEC_Count = 0 ' Add 2008.08.18 Comment Count
+                FEC_Count = oWord.Selection.Comments.Count ' Add 2008.08.18 Comment Count
                 FEC_Total = FN_Count + EN_Count + FEC_Count
                 If FEC_Total > 100 Then
                     FEC_Total = 100
@@ -1454,5 +1451,166 @@ Err_Exec:
 ErrorExit:
         TransTables = False
     End Function
+
+    '***************************************************************************
+    '* Function Name: Private Function CreateFileClone() As Boolean
+    '* Argument     :
+    '* Return Value :                         ( True - Complete )
+    '* Function     :                         訳文ファイルを作成し、そのファイルを翻訳対象とする
+    '* Maintenance  :                         ( ERR )
+    '***************************************************************************
+    Private Function CreateFileClone() As Boolean
+        ' Saves the active document under the name CreateFileNameEx gives, in its own folder, and
+        ' opens the original again beside it, so translation works on the copy (DocNew) and the
+        ' original (DocOld) is not changed. Returns False when the document has never been saved,
+        ' the user answers No, or the copy cannot be written.
+        Dim strPath As String
+        Dim strFile As String
+        Dim strExitName As String
+        Dim strMsg As String
+
+        On Error Resume Next
+        DocOld = oWord.ActiveDocument
+        strPath = DocOld.Path
+        strFile = DocOld.Name
+        If strPath = "" Or strFile = "" Then
+            MsgBox("翻訳を実行する前に現在の文書を保管してください。", MsgBoxStyle.Exclamation, "アドイン翻訳")
+            CreateFileClone = False
+            Exit Function
+        End If
+        strGenbunFullName = DocOld.FullName
+        strExitName = ""
+        strSaveName = CreateFileNameEx(strPath, strFile, strExitName)
+        strMsg = "翻訳結果を以下のファイルに作成します。よろしいですか？" & vbCr & vbCr & "訳文ファイル: " & strPath & "\" & strSaveName
+        If MsgBox(strMsg, vbQuestion + vbYesNo, "アドイン翻訳") = vbNo Then
+            CreateFileClone = False
+            Exit Function
+        End If
+
+        ' SaveAs gives the open document the copy's name; the original file is then opened again.
+        DocOld.SaveAs(FileName:=strPath & "\" & strSaveName)
+        If Err.Number <> 0 Then
+            MsgBox("訳文ファイルの作成に失敗しました。", MsgBoxStyle.OkOnly, "アドイン翻訳")
+            CreateFileClone = False
+            Exit Function
+        End If
+        DocNew = DocOld
+        DocOld = oWord.Documents.Open(FileName:=strGenbunFullName)
+        DocNew.Activate()
+        CreateFileClone = True
+    End Function
+
+    '***************************************************************************
+    '* Function Name: Private Function TransTextBox() As Boolean
+    '* Argument     : TBObj 翻訳対象のシェープ
+    '* Return Value :                         ( True - Complete )
+    '* Function     :                         テキストボックス内のテキストを翻訳
+    '* Maintenance  :                         ( ERR )
+    '***************************************************************************
+    Private Function TransTextBox(ByVal TBObj As Object, ByVal TransKeikaDlg As COMJSV8_TransKeikaDlg) As Boolean
+        ' Translates every paragraph of every text box with IsTBox set. Cancel is checked once per
+        ' shape, as TransTables does per table; cancel or a failed paragraph returns False.
+        On Error GoTo ErrorExit
+
+        Dim objShape As Word.Shape
+
+        For Each objShape In TBObj
+            If bBatch = False Then
+                Application.DoEvents()
+                If TransKeikaDlg.bSelTransFlag = True Then
+                    GoTo ErrorExit
+                End If
+            End If
+            If objShape.Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
+                If TransParagraphs(objShape.TextFrame.TextRange, True, False) = False Then
+                    GoTo ErrorExit
+                End If
+            End If
+        Next
+
+        TransTextBox = True
+        Exit Function
+ErrorExit:
+        TransTextBox = False
+    End Function
+
+    '***************************************************************************
+    '* Function Name: Private Function TransHeaderFooter() As Boolean
+    '* Argument     :
+    '* Return Value :                         ( True - Complete )
+    '* Function     :                         ヘッダー・フッターのテキストを翻訳
+    '* Maintenance  :                         ( ERR )
+    '***************************************************************************
+    Private Function TransHeaderFooter(ByVal TransKeikaDlg As COMJSV8_TransKeikaDlg) As Boolean
+        ' Translates every paragraph of each section's headers and footers (primary, first page
+        ' and even pages) with IsHorF set. Cancel is checked before each one; cancel or a failed
+        ' paragraph returns False.
+        On Error GoTo ErrorExit
+
+        Dim wksSection As Word.Section
+        Dim wksHF As Word.HeaderFooter
+        Dim hfi As Integer
+
+        For Each wksSection In oWord.ActiveDocument.Sections
+            ' 1 to 3 are the headers, 4 to 6 the footers.
+            For hfi = 1 To 6
+                If bBatch = False Then
+                    Application.DoEvents()
+                    If TransKeikaDlg.bSelTransFlag = True Then
+                        GoTo ErrorExit
+                    End If
+                End If
+                If hfi <= 3 Then
+                    wksHF = wksSection.Headers(hfi)
+                Else
+                    wksHF = wksSection.Footers(hfi - 3)
+                End If
+                If wksHF.Exists Then
+                    If TransParagraphs(wksHF.Range, False, True) = False Then
+                        GoTo ErrorExit
+                    End If
+                End If
+            Next hfi
+        Next
+
+        TransHeaderFooter = True
+        Exit Function
+ErrorExit:
+        TransHeaderFooter = False
+    End Function
+
+    ''' <summary>
+    ''' Runs ATOneParagraphProc on each paragraph of a text box or header/footer range, re-reading
+    ''' the count after each as the body loop in Main does. False when a paragraph fails.
+    ''' </summary>
+    Private Function TransParagraphs(ByVal TRange As Word.Range, ByVal IsTBox As Boolean, ByVal IsHorF As Boolean) As Boolean
+        Dim twl As Long
+        Dim W_Paras As Long
+        Dim wksParaCnt As Integer
+
+        W_Paras = TRange.Paragraphs.Count
+        twl = 0
+        While twl < W_Paras
+            twl = twl + 1
+            wksParaCnt = TRange.Paragraphs.Item(twl).Range.InlineShapes.Count
+            If ATOneParagraphProc(TRange.Paragraphs.Item(twl), twl, wksParaCnt, 0, wksParaCnt >= 1, IsTBox, False, IsHorF) = False Then
+                Return False
+            End If
+            W_Paras = TRange.Paragraphs.Count
+        End While
+        Return True
+    End Function
+
+    '***************************************************************************
+    '* Function Name: Private Sub DoubleWindowDisp()
+    '* Function     :                         原文と訳文を並べて表示
+    '* Maintenance  :                         ( ERR )
+    '***************************************************************************
+    Private Sub DoubleWindowDisp()
+        ' Shows the translated copy and the original side by side; the copy stays active.
+        On Error Resume Next
+        DocNew.Activate()
+        oWord.Windows.CompareSideBySideWith(DocOld)
+    End Sub
 
 End Module

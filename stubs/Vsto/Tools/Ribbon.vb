@@ -9,6 +9,7 @@ Namespace Microsoft.Office.Tools.Ribbon
     Public Enum RibbonControlIdType
         Custom
         Mso
+        Office
     End Enum
 
     Public Class RibbonControlId
