@@ -51,7 +51,13 @@ Public Class DialogAnswerer
         ' Mono's message box draws its text instead of holding it in a control.
         Dim field = form.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
         If field IsNot Nothing Then texts.Add(CStr(field.GetValue(form)))
-        texts.AddRange(All(Of Control)(form).Select(Function(c) c.Text).Where(Function(t) t <> ""))
+        For Each c As Control In All(Of Control)(form)
+            If TypeOf c Is ListBox Then
+                texts.Add(String.Join(", ", DirectCast(c, ListBox).Items.Cast(Of Object)()))
+            ElseIf c.Text <> "" Then
+                texts.Add(c.Text)
+            End If
+        Next
         Return String.Join(" | ", texts)
     End Function
 

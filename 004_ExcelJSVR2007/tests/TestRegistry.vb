@@ -1,7 +1,7 @@
 ' Test helper: keeps the registry of a test run in a folder of its own, and gives each test a clean
-' one. Mono reads its registry folders once per process (the machine store from
-' MONO_REGISTRY_PATH, the user store from the home folder), so the folder is set before the first
-' registry use and Reset empties both hives between tests. 002's and 005's tests link this file.
+' one. Mono fixes its two registry folders (user and machine store) at the first registry use of a
+' process, so they are set before it; Reset empties both hives between tests. 002's and 005's tests
+' link this file.
 Imports Microsoft.Win32
 Imports System.Windows.Forms
 
@@ -10,10 +10,11 @@ Public NotInheritable Class TestRegistry
 
     Private Shared Function Prepare() As String
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "registry-" & Guid.NewGuid().ToString("N"))
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(dir, "machine"))
-        Dim userStore = Type.GetType("Microsoft.Win32.UnixRegistryApi")?.GetField("user_store", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
-        If userStore Is Nothing Then Throw New PlatformNotSupportedException("Mono's registry is needed")
-        userStore.SetValue(Nothing, IO.Path.Combine(dir, "user"))
+        Dim handler As Type = GetType(Registry).Assembly.GetType("Microsoft.Win32.KeyHandler")
+        If handler Is Nothing Then Throw New PlatformNotSupportedException("Mono's registry is needed")
+        For Each store As String In {"user", "machine"}
+            handler.GetField(store & "_store", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, IO.Path.Combine(dir, store))
+        Next
         Return dir
     End Function
 
