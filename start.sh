@@ -14,6 +14,6 @@ case "$cmd" in
   trust) exec bash "$top/003_TrustInstaller/trust.sh" "$@" ;;
   excel) host 004_ExcelJSVR2007/src/bin/Debug/net48/ExcelJSVR2007.dll "$@" ;;
   powerpoint) host 002_PPointJSVR2007/src/bin/Debug/net48/PPointJSVR2007.dll "$@" ;;
-  word) host 005_WordJSVR2007/src/bin/Debug/net48/WordJSVR2007.dll "$@" ;;
+  word) OFFICEHOST_ADDIN="$top/005_WordJSVR2007/src/bin/Debug/net48/WordJSVR2007.dll" exec mono "$top/stubs/OfficeHost/bin/Debug/net48/OfficeHost.exe" "$@" ;;
   *) sed -n 2,5p "$0"; exit 2 ;;
 esac

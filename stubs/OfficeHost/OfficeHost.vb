@@ -13,6 +13,9 @@ Imports Microsoft.Office.Tools.Ribbon
 Module OfficeHost
     <STAThread>
     Function Main(args() As String) As Integer
+        ' Word reads its own command line (GetCommandLineArgs: program, document, options): start.sh
+        ' names the Word add-in in OFFICEHOST_ADDIN so that the process's words are Word's.
+        If Environment.GetEnvironmentVariable("OFFICEHOST_ADDIN") <> "" Then args = {Environment.GetEnvironmentVariable("OFFICEHOST_ADDIN")}.Concat(args).ToArray()
         If args.Length < 2 Then
             Console.Error.WriteLine("usage: OfficeHost <add-in assembly> <document> [control ...]")
             Return 2
