@@ -189,7 +189,19 @@ void DestroyString(int *slot) { free(strings[*slot]); strings[*slot] = 0; *slot 
 int GetStringLength(const int *slot) { return strings[*slot] ? (int)strlen(strings[*slot]) : 0; }
 char GetCharAt(const int *slot, int i) { return strings[*slot][i]; }
 
-/* Processes: the numeric entries of /proc; a process's name is its /proc/<pid>/comm. */
+/* Processes: the numeric entries of /proc but ended ones (zombies, state Z); a process's name is
+ * its /proc/<pid>/comm. */
+static int running(const char *pid)
+{
+    char path[64], stat[512], *p;
+    FILE *f;
+    snprintf(path, sizeof path, "/proc/%s/stat", pid);
+    if (!(f = fopen(path, "r"))) return 0;
+    p = fgets(stat, sizeof stat, f) ? strrchr(stat, ')') : 0;
+    fclose(f);
+    return p && p[1] == ' ' && p[2] != 'Z';
+}
+
 static int list_processes(unsigned *pids, int max)
 {
     DIR *d = opendir("/proc");
@@ -197,7 +209,7 @@ static int list_processes(unsigned *pids, int max)
     int n = 0;
     if (!d) return 0;
     while ((e = readdir(d)) && n < max)
-        if (isdigit((unsigned char)e->d_name[0])) pids[n++] = (unsigned)atoi(e->d_name);
+        if (isdigit((unsigned char)e->d_name[0]) && running(e->d_name)) pids[n++] = (unsigned)atoi(e->d_name);
     closedir(d);
     return n;
 }
