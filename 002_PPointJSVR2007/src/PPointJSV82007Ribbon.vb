@@ -17,7 +17,7 @@ Partial Public Class PPointJSV82007Ribbon
     '<------------------------------------
     Private Declare Function FindWindow Lib "USER32.DLL" _
             Alias "FindWindow" (ByVal lpClassName As String, _
-                                ByVal lpWindowName As String) As IntPtr
+                                <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
 
 
     ' <----------------------------------
