@@ -95,9 +95,9 @@ Partial Public Class COMJSV8EnvDialog
         '
         'SJISFont
         '
-        Me.SJISFont.Location = New System.Drawing.Point(150, 145)
+        Me.SJISFont.Location = New System.Drawing.Point(180, 145)
         Me.SJISFont.Name = "SJISFont"
-        Me.SJISFont.Size = New System.Drawing.Size(220, 19)
+        Me.SJISFont.Size = New System.Drawing.Size(230, 19)
         Me.SJISFont.TabIndex = 6
         '
         'LabelEnglishFont
@@ -110,9 +110,9 @@ Partial Public Class COMJSV8EnvDialog
         '
         'EnglishFont
         '
-        Me.EnglishFont.Location = New System.Drawing.Point(150, 172)
+        Me.EnglishFont.Location = New System.Drawing.Point(180, 172)
         Me.EnglishFont.Name = "EnglishFont"
-        Me.EnglishFont.Size = New System.Drawing.Size(220, 19)
+        Me.EnglishFont.Size = New System.Drawing.Size(230, 19)
         Me.EnglishFont.TabIndex = 8
         '
         'LabelGBFont
@@ -125,9 +125,9 @@ Partial Public Class COMJSV8EnvDialog
         '
         'GBFont
         '
-        Me.GBFont.Location = New System.Drawing.Point(150, 199)
+        Me.GBFont.Location = New System.Drawing.Point(180, 199)
         Me.GBFont.Name = "GBFont"
-        Me.GBFont.Size = New System.Drawing.Size(220, 19)
+        Me.GBFont.Size = New System.Drawing.Size(230, 19)
         Me.GBFont.TabIndex = 10
         '
         'LabelBIG5Font
@@ -140,9 +140,9 @@ Partial Public Class COMJSV8EnvDialog
         '
         'BIG5Font
         '
-        Me.BIG5Font.Location = New System.Drawing.Point(150, 226)
+        Me.BIG5Font.Location = New System.Drawing.Point(180, 226)
         Me.BIG5Font.Name = "BIG5Font"
-        Me.BIG5Font.Size = New System.Drawing.Size(220, 19)
+        Me.BIG5Font.Size = New System.Drawing.Size(230, 19)
         Me.BIG5Font.TabIndex = 12
         '
         'LabelKoreanFont
@@ -155,14 +155,14 @@ Partial Public Class COMJSV8EnvDialog
         '
         'KoreanFont
         '
-        Me.KoreanFont.Location = New System.Drawing.Point(150, 253)
+        Me.KoreanFont.Location = New System.Drawing.Point(180, 253)
         Me.KoreanFont.Name = "KoreanFont"
-        Me.KoreanFont.Size = New System.Drawing.Size(220, 19)
+        Me.KoreanFont.Size = New System.Drawing.Size(230, 19)
         Me.KoreanFont.TabIndex = 14
         '
         'OK_Button
         '
-        Me.OK_Button.Location = New System.Drawing.Point(200, 285)
+        Me.OK_Button.Location = New System.Drawing.Point(240, 285)
         Me.OK_Button.Name = "OK_Button"
         Me.OK_Button.Size = New System.Drawing.Size(80, 23)
         Me.OK_Button.TabIndex = 15
@@ -171,7 +171,7 @@ Partial Public Class COMJSV8EnvDialog
         '
         'Cancel_Button
         '
-        Me.Cancel_Button.Location = New System.Drawing.Point(290, 285)
+        Me.Cancel_Button.Location = New System.Drawing.Point(330, 285)
         Me.Cancel_Button.Name = "Cancel_Button"
         Me.Cancel_Button.Size = New System.Drawing.Size(80, 23)
         Me.Cancel_Button.TabIndex = 16
@@ -184,7 +184,7 @@ Partial Public Class COMJSV8EnvDialog
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.Cancel_Button
-        Me.ClientSize = New System.Drawing.Size(390, 320)
+        Me.ClientSize = New System.Drawing.Size(430, 320)
         Me.Controls.Add(Me.CreateBook)
         Me.Controls.Add(Me.CreateSheet)
         Me.Controls.Add(Me.SelToClipboard)
