@@ -1271,7 +1271,7 @@ CreateFileNameEx_Err:
 
     ''' <summary>
     ''' Lists the files directly in strPath that match "*" &amp; strExitName and compares each full
-    ''' path with strPath &amp; "\" &amp; strName. Any error, such as a missing folder, returns
+    ''' path with strPath and strName joined by the system's separator. Any error, such as a missing folder, returns
     ''' False.
     ''' </summary>
     Public Function ExistFile(ByVal strPath As String, ByVal strName As String, ByVal strExitName As String) As Boolean
@@ -1282,7 +1282,7 @@ CreateFileNameEx_Err:
 
         ExistFile = False
         wkFile = "*" + strExitName
-        MyFileName = strPath + "\" + strName
+        MyFileName = System.IO.Path.Combine(strPath, strName)
         NoExiteCount = -1
         For Each foundFile As String In My.Computer.FileSystem.GetFiles( _
            strPath, _

@@ -6,7 +6,7 @@ Namespace Microsoft.Office.Interop.Word
     Friend Module DocumentText
 
         Sub Read(d As Document, text As String)
-            Dim table As Table = Nothing, row As Integer, list As TableOfContents = Nothing
+            Dim table As Table = Nothing, row As Integer, list As TableOfContents = Nothing, sel() As String = {"0", "0"}
             For Each line As String In text.Replace(vbCr, "").Split(ChrW(10))
                 If line.StartsWith("  ") AndAlso list IsNot Nothing Then list.Entries.Add(line.Substring(2)) : Continue For
                 list = Nothing
@@ -34,6 +34,8 @@ Namespace Microsoft.Office.Interop.Word
                         Dim s As Story = If(kind = "header", d.HeaderStory, d.FooterStory)
                         Parse(s, rest, New Fmt)
                         Append(s, ChrW(13), New Fmt)
+                    Case "select"
+                        sel = rest.Split(" "c)
                     Case "toc", "index"
                         list = If(kind = "toc", New TableOfContents(d.Main), New Index(d.Main))
                         Append(d.Main, ChrW(1), New Fmt, list)
@@ -46,6 +48,7 @@ Namespace Microsoft.Office.Interop.Word
                         End If
                 End Select
             Next
+            d.ActiveWindow.Selection.SetRange(CInt(sel(0)), CInt(sel(1)))
         End Sub
 
         Private Sub Append(s As Story, ch As Char, f As Fmt, Optional obj As Object = Nothing)

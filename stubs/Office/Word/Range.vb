@@ -315,9 +315,10 @@ Namespace Microsoft.Office.Interop.Word
             S.Doc.ActiveWindow.Selection.R = New Range(S, Start, [End])
         End Sub
 
+        ' Paragraph marks reach the clipboard as CR LF, as Word copies text.
         Public Sub Copy()
             Clipboard.Clear()
-            If Text <> "" Then Clipboard.SetText(Text)
+            If Text <> "" Then Clipboard.SetText(Text.Replace(vbCr, vbCrLf))
         End Sub
     End Class
 
@@ -443,7 +444,7 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         Public Sub Paste()
-            R.Text = Clipboard.GetText()
+            R.Text = Clipboard.GetText().Replace(vbCrLf, vbCr)
             R.SetRange(R.End, R.End)
         End Sub
 
