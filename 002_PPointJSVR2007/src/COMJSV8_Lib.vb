@@ -579,7 +579,7 @@ COM_CATCH_LABEL:
 
 
     ''' <summary>
-    ''' Returns True when strPath holds a file whose full path equals strPath &amp; "\" &amp;
+    ''' Returns True when strPath holds a file whose full path equals strPath joined with
     ''' strName. Any error, such as a missing directory, returns False, which reads as "no such
     ''' file".
     ''' </summary>
@@ -594,7 +594,7 @@ COM_CATCH_LABEL:
         ' Only names ending in the extension are listed, so strExitName must be the extension of
         ' strName.
         strFilter = "*" & strExitName
-        strTarget = strPath & "\" & strName
+        strTarget = My.Computer.FileSystem.CombinePath(strPath, strName)
         'ファイル取得
 
         lngRC = -1

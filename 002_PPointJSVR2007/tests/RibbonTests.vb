@@ -1,0 +1,106 @@
+' The PowerPoint ribbon's jobs but the translations, each through the ribbon as the Office host
+' joins it.
+Imports Microsoft.Win32
+Imports OfficeHost
+
+Public Class RibbonTests
+    Inherits AddInTest
+
+    Private Const Machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\QUATEVEL\ExciteOffice"
+
+    <Fact>
+    Public Sub LoadAndClose_DefaultsAtFirstRunTablesFromTheEngineSettingsSaved()
+        Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
+        Registry.SetValue(Machine, "TITLE", "Office Test")
+        Dim s As Session = Start()
+        Assert.Equal("True", Registry.GetValue(Settings, "CREATE_NEW_BOOK", Nothing))
+        Assert.Equal("Office Test", s.Controls().First(Function(c) c.Name = "COMPPJSVRAddin").Label)
+        Assert.Equal("中国語(簡)→日本語▼", s.Button("TransMethodBtn").Label)
+        Assert.Equal("プレゼンテーション翻訳▼", s.Button("BSRSelBtn").Label)
+        Assert.Matches("^翻訳ご利用率： \d+%$", s.Button("JUMPEXITEBTN").SuperTip)
+        s.Close()
+
+        ' A saved pair beyond the installed ones falls back to the first, and Close saves that.
+        Registry.SetValue(Settings, "CJJC_SELECT", "4")
+        Registry.SetValue(Settings, "BSR_SELECT", "3")
+        s = Start()
+        Assert.Equal("中国語(簡)→日本語▼", s.Button("TransMethodBtn").Label)
+        Assert.Equal("範囲指定翻訳       ▼", s.Button("BSRSelBtn").Label)
+        s.Close()
+        Assert.Equal("1", Registry.GetValue(Settings, "CJJC_SELECT", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub TransMethodBtn_ChosenPairBecomesLabelAndSetting()
+        Dim s As Session = Start()
+        Dim seen = Answered(s, "TransMethodBtn", DialogAnswerer.Choose(7, "OK"))
+        Assert.Contains("日本語→韓国語", seen.Single())
+        Answered(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
+        Assert.Equal("日本語→韓国語     ▼", s.Button("TransMethodBtn").Label)
+        s.Close()
+        Assert.Equal("8", Registry.GetValue(Settings, "CJJC_SELECT", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub BSRSelBtn_ChosenScopeBecomesLabelAndSetting()
+        Dim s As Session = Start()
+        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(1, "OK"))
+        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(2, "キャンセル"))
+        Assert.Equal("シート翻訳▼", s.Button("BSRSelBtn").Label.Replace(" ", ""))
+        s.Close()
+        Assert.Equal("2", Registry.GetValue(Settings, "BSR_SELECT", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub EnvSettingBTN_OkKeepsChangesForTheNextLoadAndCancelDropsThem()
+        Dim s As Session = Start()
+        Answered(s, "EnvSettingBTN", Sub(f)
+                                         DirectCast(f.Controls("CreateSheet"), CheckBox).Checked = False
+                                         f.Controls("EnglishFont").Text = "DejaVu Serif"
+                                         DialogAnswerer.Click("OK")(f)
+                                     End Sub)
+        s.Close()
+        Assert.Equal("False", Registry.GetValue(Settings, "CREATE_NEW_SHEET", Nothing))
+        Assert.Equal("DejaVu Serif", Registry.GetValue(Settings, "ENGLISHFONT", Nothing))
+
+        s = Start()
+        Dim shown As Boolean
+        Answered(s, "EnvSettingBTN", Sub(f)
+                                         shown = f.Controls("EnglishFont").Text = "DejaVu Serif"
+                                         DirectCast(f.Controls("CreateSheet"), CheckBox).Checked = True
+                                         DialogAnswerer.Click("キャンセル")(f)
+                                     End Sub)
+        s.Close()
+        Assert.True(shown)
+        Assert.Equal("False", Registry.GetValue(Settings, "CREATE_NEW_SHEET", Nothing))
+    End Sub
+
+    <Theory>
+    <InlineData("JUMPEXITEBTN", "translation site would open here, for PowerPoint")>
+    <InlineData("ExciteHelpBTN", "translation help would open here, for PowerPoint")>
+    <InlineData("VerInfoBTN", "Languages installed: 31")>
+    <InlineData("TransStateBTN", "Characters translated:")>
+    Public Sub EngineButtons_ShowTheEnginesMessage(control As String, message As String)
+        Dim s As Session = Start()
+        Dim seen = Answered(s, control, DialogAnswerer.Click("OK"))
+        s.Close()
+        Assert.Contains(message, seen.Single())
+    End Sub
+
+    <Fact>
+    Public Sub RefReibunBTN_StartsTheToolTheMachineKeyNames()
+        Dim marker As String = IO.Path.Combine(Folder, "started")
+        IO.File.WriteAllText(IO.Path.Combine(Folder, "reibun.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
+        Process.Start("chmod", "+x " & IO.Path.Combine(Folder, "reibun.sh")).WaitForExit()
+        Registry.SetValue(Machine, "INSTPATH", Folder & "/")
+        Registry.SetValue(Machine, "FNBUNREI", "reibun.sh")
+        Dim s As Session = Start()
+        s.Click("RefReibunBTN")
+        s.Close()
+        Dim deadline As Date = Now.AddSeconds(10)
+        Do Until IO.File.Exists(marker) OrElse Now > deadline
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.True(IO.File.Exists(marker))
+    End Sub
+End Class
