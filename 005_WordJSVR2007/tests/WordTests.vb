@@ -65,6 +65,7 @@ Public Class WordTests
         Dim run = Function(args As String)
                       Dim p As New Process With {.StartInfo = New ProcessStartInfo("mono", """" & host & """ """ & doc & """ " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True}}
                       p.StartInfo.EnvironmentVariables("OFFICEHOST_ADDIN") = GetType(ThisAddIn).Assembly.Location
+                      p.StartInfo.EnvironmentVariables("HOME") = dir ' Mono's user registry for the host
                       p.Start()
                       Dim out As Threading.Tasks.Task(Of String) = p.StandardOutput.ReadToEndAsync()
                       ' The clipboard is this process's: it answers the host while waiting.
@@ -190,6 +191,16 @@ Public Class WordTests
         Assert.Contains("p {fefont=ＭＳ 明朝;felang=1041:[10] 本文二}{fn:{fefont=ＭＳ 明朝;felang=1041:[10] 脚注二}}", result)
         Assert.Contains("footer {fefont=ＭＳ 明朝;felang=1041:[10] フッター一}¶{fefont=ＭＳ 明朝;felang=1041:[10] フッター二}", result)
         Assert.Equal(Full, IO.File.ReadAllText(doc))
+        s.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Translations_RefusedWhenTheEngineCannotStartThePair()
+        Dim s As Session = Start("p 本文" & vbLf & "select 0 2" & vbLf, createBook:="False")
+        Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
+        Assert.Empty(Answered(s, "ALLTransBTN"))
+        Assert.Empty(Answered(s, "SelTransBTN"))
+        Assert.DoesNotContain("[10]", Text(s))
         s.Close()
     End Sub
 
