@@ -3,7 +3,8 @@
 ' Registers the engine stand-in with the add-in's own libExciteTrans.so, creates the stand-in
 ' Application (the type of ThisAddIn's Application) and opens the document in it, starts the
 ' add-in, loads its ribbon, prints the controls, clicks each named control (printing them again),
-' closes the ribbon, shuts the add-in down and prints every open document. Tests drive an add-in
+' closes the ribbon, shuts the add-in down and prints every open document and the clipboard's
+' text. Tests drive an add-in
 ' through the same steps with Session.
 Imports System.IO
 Imports System.Reflection
@@ -30,10 +31,16 @@ Module OfficeHost
             End If
             Console.WriteLine("click " & name)
             session.Click(name)
+            ' A dialog left open without waiting for it (modeless) stays up until the user closes it.
+            Do While Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Any(Function(f) f.Visible)
+                Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
             PrintControls(session)
         Next
         session.Close()
         Console.WriteLine(session.App.ToText())
+        If Windows.Forms.Clipboard.ContainsText() Then Console.WriteLine("clipboard: " & Windows.Forms.Clipboard.GetText())
         Return 0
     End Function
 
