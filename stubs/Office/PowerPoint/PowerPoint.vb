@@ -100,10 +100,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class Presentation
-        Public ReadOnly Property Application As Application
+        Friend ReadOnly Application As Application
         Public ReadOnly Property Slides As New Slides
         ''' <summary>Empty while the presentation has never been saved.</summary>
-        Public Property FullName As String
+        Friend FullName As String
 
         Friend Sub New(app As Application, fullName As String)
             Application = app
@@ -237,7 +237,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Me.parent = parent
         End Sub
 
-        Public ReadOnly Property SlideIndex As Integer
+        Friend ReadOnly Property SlideIndex As Integer
             Get
                 Return parent.List.IndexOf(Me) + 1
             End Get
@@ -256,7 +256,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class Shape
         Public ReadOnly Property Type As MsoShapeType
         ''' <summary>The width text lays out in, in points; a table's is its columns' width.</summary>
-        Public Property Width As Single
+        Friend Width As Single
         Private ReadOnly frame As TextFrame
         Private ReadOnly effect As TextEffectFormat
         Private ReadOnly items As Shapes
