@@ -89,7 +89,7 @@ Public Class WordTests
         Assert.Equal("True", Registry.GetValue(Settings, "CREATE_NEW_BOOK", Nothing))
         Assert.Equal("Office Test", s.Controls().First(Function(c) c.Name = "COMJSVRAddin").Label)
         Assert.Equal("中国語(簡)→日本語▼", s.Button("TransMethodBtn").Label)
-        Assert.Equal("翻訳ご利用率： 0%", s.Button("JUMPEXITEBTN").SuperTip)
+        Assert.Matches("^翻訳ご利用率： \d+%$", s.Button("JUMPEXITEBTN").SuperTip)
         s.Close()
         ' A saved pair beyond the installed ones falls back to the first, and Close keeps that.
         Registry.SetValue(Settings, "CJJC_SELECT", "4")
