@@ -171,6 +171,16 @@ text A1: Secret
     End Sub
 
     <Fact>
+    Public Sub Sheet_InPlace_AfterTheConfirmation()
+        Dim s As Session = Start(Doc, 2)
+        Dim seen = Translate(s, DialogAnswerer.Click("継続"), DialogAnswerer.Click("OK"))
+        Assert.Equal(2, seen.Count)
+        Assert.Contains("翻訳確認", seen(0))
+        Assert.Contains("シート翻訳が終了しました。", seen(1))
+        Assert.Equal(Lf("book: Test.xlsx" & vbLf & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & "chart: Chart1" & vbLf & Sheet2 & Hidden & vbLf), Text(s))
+    End Sub
+
+    <Fact>
     Public Sub Range_InPlace_AfterTheConfirmation()
         Dim s As Session = Start(Doc, 3)
         Dim seen = Translate(s, DialogAnswerer.Click("継続"))
@@ -191,6 +201,11 @@ text A1: Secret
         Dim work As String = "sheet: QuatevelSoftwareTemporarySheet" & vbLf & "visible: veryhidden" & vbLf & "selection: $A$1:$A$2" & vbLf &
             "text A1 [Times New Roman]: [01] Hello" & vbLf & "text A2 [Times New Roman]: [01] Good morning\n[01] See you" & vbLf
         Assert.Equal(before.Replace("sheet: Sheet1" & vbLf, work & "sheet: Sheet1" & vbLf), Text(s))
+        ' The next run deletes the work sheet before it makes a new one of the same name.
+        Clipboard.Clear()
+        Translate(s, DialogAnswerer.Click("OK"))
+        Assert.Equal(before.Replace("sheet: Sheet1" & vbLf, work & "sheet: Sheet1" & vbLf), Text(s))
+        Assert.StartsWith("[01] Hello", Clipboard.GetText())
     End Sub
 
     <Theory>
