@@ -168,11 +168,11 @@ Module JSV8TransCJBook
 
                 objWorksheetKai = oExcel.ActiveWorkbook.Sheets(i)
 
+                objWorksheetKai.Activate()
+
                 If strSheetname = "" Then
                     strSheetname = objWorksheetKai.Name
                 End If
-
-                objWorksheetKai.Activate()
                 objWorksheetKai.Cells.Select()
 
                 If CanTranslate() Then

@@ -11,8 +11,13 @@ Public Class TranslationTests
     Private Const Settings As String = "HKEY_CURRENT_USER\Software\Quatevel\ExciteOffice\EXCEL"
     Private ReadOnly file As String = IO.Path.GetTempFileName()
 
+    ' Two worksheets and a chart sheet behind a hidden first sheet, which no command can activate.
     Private Const Doc As String = "book: Test.xlsx
+sheet: Hidden
+visible: hidden
+text A1: Secret
 sheet: Sheet1
+active: yes
 selection: A1:A2
 text A1: Hello
 text A2: Good morning\nSee you
@@ -31,9 +36,6 @@ text A1: Second
 text C3: Third
 callout Note 1: Note
 centerheader: Head
-sheet: Hidden
-visible: hidden
-text A1: Secret
 "
 
     Private Const Sheet1 As String = "selection: $A$1:$A$2
@@ -131,7 +133,7 @@ text A1: Secret
         Dim before As String = Text(s)
         Dim seen = Translate(s, DialogAnswerer.Click("OK"))
         Assert.Contains("ブック翻訳が終了しました。", seen.Single())
-        Assert.Equal(before & Lf("book: Book1" & vbLf & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & Sheet2Translated & Hidden & vbLf), Text(s))
+        Assert.Equal(before & Lf("book: Book1" & vbLf & Hidden & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & Sheet2Translated & vbLf), Text(s))
     End Sub
 
     <Fact>
@@ -141,7 +143,7 @@ text A1: Secret
         Assert.Equal(2, seen.Count)
         Assert.Contains("翻訳確認", seen(0))
         Assert.Contains("ブック翻訳が終了しました。", seen(1))
-        Assert.Equal(Lf("book: Test.xlsx" & vbLf & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & "chart: Chart1" & vbLf & Sheet2Translated & Hidden & vbLf), Text(s))
+        Assert.Equal(Lf("book: Test.xlsx" & vbLf & Hidden & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & "chart: Chart1" & vbLf & Sheet2Translated & vbLf), Text(s))
     End Sub
 
     <Fact>
@@ -166,8 +168,8 @@ text A1: Secret
         Dim s As Session = Start(Doc, 2, newSheet:=True)
         Dim seen = Translate(s, DialogAnswerer.Click("OK"))
         Assert.Contains("シート翻訳が終了しました。", seen.Single())
-        Assert.Equal(Lf("book: Test.xlsx" & vbLf & "sheet: Sheet1" & vbLf & Sheet1 & "sheet: Sheet1 (2)" & vbLf & "active: yes" & vbLf & Sheet1Translated &
-                        "chart: Chart1" & vbLf & Sheet2 & Hidden & vbLf), Text(s))
+        Assert.Equal(Lf("book: Test.xlsx" & vbLf & Hidden & "sheet: Sheet1" & vbLf & Sheet1 & "sheet: Sheet1 (2)" & vbLf & "active: yes" & vbLf & Sheet1Translated &
+                        "chart: Chart1" & vbLf & Sheet2 & vbLf), Text(s))
     End Sub
 
     <Fact>
@@ -177,7 +179,7 @@ text A1: Secret
         Assert.Equal(2, seen.Count)
         Assert.Contains("翻訳確認", seen(0))
         Assert.Contains("シート翻訳が終了しました。", seen(1))
-        Assert.Equal(Lf("book: Test.xlsx" & vbLf & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & "chart: Chart1" & vbLf & Sheet2 & Hidden & vbLf), Text(s))
+        Assert.Equal(Lf("book: Test.xlsx" & vbLf & Hidden & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & Sheet1Translated & "chart: Chart1" & vbLf & Sheet2 & vbLf), Text(s))
     End Sub
 
     <Fact>
@@ -186,7 +188,7 @@ text A1: Secret
         Dim seen = Translate(s, DialogAnswerer.Click("継続"))
         Assert.Contains("翻訳確認", seen.Single())
         Dim translated As String = Sheet1.Replace("text A1: Hello", "text A1: [01] Hello").Replace("text A2: Good morning\nSee you", "text A2: [01] Good morning\n[01] See you")
-        Assert.Equal(Lf("book: Test.xlsx" & vbLf & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & translated & "chart: Chart1" & vbLf & Sheet2 & Hidden & vbLf), Text(s))
+        Assert.Equal(Lf("book: Test.xlsx" & vbLf & Hidden & "sheet: Sheet1" & vbLf & "active: yes" & vbLf & translated & "chart: Chart1" & vbLf & Sheet2 & vbLf), Text(s))
     End Sub
 
     ' The clipboard route works on a copy in a hidden sheet, so even a protected sheet is read.
