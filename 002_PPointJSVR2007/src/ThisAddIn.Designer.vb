@@ -2,8 +2,6 @@
 ' The add-in's designer part, as Visual Studio generates it: the base class and the Application
 ' field that Office (here the Office host stand-in) sets before Startup.
 '------------------------------------------------------------------------------
-Option Strict Off
-Option Explicit On
 
 Partial Public NotInheritable Class ThisAddIn
     Inherits Microsoft.Office.Tools.AddIn

@@ -2,8 +2,6 @@
 ' The project's strongly typed resources (My.Resources), as Visual Studio generates them from
 ' Resources.resx: the ribbon's button images ExOf16 and btnCfg.
 '------------------------------------------------------------------------------
-Option Strict On
-Option Explicit On
 
 Namespace My.Resources
 
