@@ -106,12 +106,10 @@ Namespace Microsoft.Office.Interop.Word
     End Class
 
     Public Class Window
-        Public ReadOnly Property Document As Document
         Public ReadOnly Property View As New View
         Public ReadOnly Property Selection As Selection
 
         Friend Sub New(doc As Document)
-            Document = doc
             Selection = New Selection(doc.Main)
         End Sub
     End Class
@@ -258,12 +256,10 @@ Namespace Microsoft.Office.Interop.Word
     Public Class Cell
         Friend ReadOnly Table As Table
         Public ReadOnly Property RowIndex As Integer
-        Public ReadOnly Property ColumnIndex As Integer
 
-        Friend Sub New(table As Table, row As Integer, column As Integer)
+        Friend Sub New(table As Table, row As Integer)
             Me.Table = table
             RowIndex = row
-            ColumnIndex = column
         End Sub
 
         ' From the cell's first character through its end-of-cell mark.
@@ -370,12 +366,6 @@ Namespace Microsoft.Office.Interop.Word
         Friend Sub New(own As Story)
             Me.Own = own
         End Sub
-
-        Public ReadOnly Property HasText As Integer
-            Get
-                Return If(Own.Text.Length > 0, -1, 0)
-            End Get
-        End Property
 
         Public ReadOnly Property TextRange As Range
             Get

@@ -18,10 +18,8 @@ Namespace Microsoft.Office.Interop.Word
                     Case "row"
                         If table Is Nothing Then table = New Table(d.Main) : row = 0
                         row += 1
-                        Dim col As Integer = 0
                         For Each c As String In rest.Split({" | "}, StringSplitOptions.None)
-                            col += 1
-                            Dim f As New Fmt With {.Cell = New Cell(table, row, col)}
+                            Dim f As New Fmt With {.Cell = New Cell(table, row)}
                             Parse(d.Main, c, f)
                             Append(d.Main, ChrW(7), f)
                         Next

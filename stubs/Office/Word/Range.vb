@@ -161,24 +161,18 @@ Namespace Microsoft.Office.Interop.Word
             Return inside
         End Function
 
-        Public Property Start As Integer
+        Public ReadOnly Property Start As Integer
             Get
                 Follow()
                 Return _start
             End Get
-            Set(value As Integer)
-                SetRange(value, Math.Max(value, [End]))
-            End Set
         End Property
 
-        Public Property [End] As Integer
+        Public ReadOnly Property [End] As Integer
             Get
                 Follow()
                 Return _end
             End Get
-            Set(value As Integer)
-                SetRange(Math.Min(Start, value), value)
-            End Set
         End Property
 
         Public Sub SetRange(Start As Integer, [End] As Integer)
@@ -432,10 +426,6 @@ Namespace Microsoft.Office.Interop.Word
             If Not R.S.Doc.App.Options.ReplaceSelection Then R.SetRange(R.Start, R.Start)
             R.Text = Text
             R.SetRange(R.End, R.End)
-        End Sub
-
-        Public Sub Copy()
-            R.Copy()
         End Sub
 
         Public Sub Cut()
