@@ -123,7 +123,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Workbooks
-        Implements IEnumerable
         Friend ReadOnly Items As New List(Of Workbook)
 
         Public ReadOnly Property Count As Integer
@@ -131,17 +130,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return Items.Count
             End Get
         End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As Workbook
-            Get
-                If TypeOf Index Is String Then Return Items.First(Function(b) String.Equals(b.Name, Index, StringComparison.OrdinalIgnoreCase))
-                Return Items(CInt(Index) - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
     End Class
 
     Public Class Workbook

@@ -129,14 +129,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ' 1-based index or shape name.
-        Default Public ReadOnly Property Item(Index As Object) As Shape
-            Get
-                If TypeOf Index Is String Then Return Items.First(Function(s) s.Name = CStr(Index))
-                Return Items(CInt(Index) - 1)
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Items.GetEnumerator()
         End Function

@@ -7,7 +7,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     ' Sheets of a workbook; Worksheets is the same list without chart sheets.
     Public Class Sheets
-        Implements IEnumerable
         Private ReadOnly Book As Workbook
         Private ReadOnly OnlyWorksheets As Boolean
 
@@ -60,10 +59,6 @@ Namespace Microsoft.Office.Interop.Excel
                 If s Is Book.ActiveObj OrElse nb.ActiveObj Is Nothing Then nb.ActiveObj = c
             Next
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List().GetEnumerator()
-        End Function
     End Class
 
     ' What worksheets and chart sheets share (not a type of Excel's own).
@@ -220,15 +215,9 @@ Namespace Microsoft.Office.Interop.Excel
             End If
         End Sub
 
-        ' Copies the sheet before or after another, as "Name (2)", and activates the copy; with
-        ' neither, into a new workbook.
+        ' Copies the sheet before or after another, as "Name (2)", and activates the copy.
         Public Sub Copy(Optional Before As Object = Nothing, Optional After As Object = Nothing)
             Dim target As SheetBase = If(Before, After)
-            If target Is Nothing Then
-                Dim nb = Book.App.NewBook()
-                nb.ActiveObj = CloneTo(nb)
-                Return
-            End If
             Dim tb = target.Book, n = 2
             While tb.Items.Any(Function(s) String.Equals(s.Name, Name & " (" & n & ")", StringComparison.OrdinalIgnoreCase))
                 n += 1
