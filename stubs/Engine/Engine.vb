@@ -23,7 +23,6 @@ Public Class Engine
 
     Private Shared registered As EngineCall
     Private Shared ReadOnly flags As New Dictionary(Of String, Integer)
-    Private Shared pairCode As String
     Private Shared translated As Integer
 
     ''' <summary>
@@ -75,14 +74,10 @@ Public Class Engine
                 Return 0
             Case "JSWordEnd"
                 flags.Clear()
-                pairCode = Nothing
                 Return 0
             Case "JSWordAppInitial"
-                If Not IsKnownPair(a) Then Return 1
-                pairCode = a
-                Return 0
+                Return If(IsKnownPair(a), 0, 1)
             Case "JSWordClose"
-                pairCode = Nothing
                 Return 0
             Case "JSWordKjdllState"
                 ' "Set" keeps the flag's value; "Get" gives it back and clears it.

@@ -77,16 +77,10 @@ Public Class Session
             End Function
         Dim types() As Type = Assembly.LoadFrom(addInFile).GetTypes()
         AddIn = Create(types, GetType(AddIn))
-        Dim member As MemberInfo = AddIn.GetType().GetMember("Application", BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)(0)
-        If TypeOf member Is FieldInfo Then
-            App = Activator.CreateInstance(DirectCast(member, FieldInfo).FieldType)
-            App.OpenFile(Path.GetFullPath(document))
-            DirectCast(member, FieldInfo).SetValue(AddIn, App)
-        Else
-            App = Activator.CreateInstance(DirectCast(member, PropertyInfo).PropertyType)
-            App.OpenFile(Path.GetFullPath(document))
-            DirectCast(member, PropertyInfo).SetValue(AddIn, App)
-        End If
+        Dim field As FieldInfo = AddIn.GetType().GetField("Application", BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+        App = Activator.CreateInstance(field.FieldType)
+        App.OpenFile(Path.GetFullPath(document))
+        field.SetValue(AddIn, App)
         AddIn.OnStartup()
         Ribbon = Create(types, GetType(OfficeRibbon))
     End Sub

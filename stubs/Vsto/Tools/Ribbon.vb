@@ -22,11 +22,6 @@ Namespace Microsoft.Office.Tools.Ribbon
 
     Public Class RibbonControlEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Control As RibbonControl
-
-        Public Sub New(control As RibbonControl)
-            Me.Control = control
-        End Sub
     End Class
 
     Public MustInherit Class RibbonComponent
@@ -58,7 +53,7 @@ Namespace Microsoft.Office.Tools.Ribbon
         Public Event Click As EventHandler(Of RibbonControlEventArgs)
 
         Public Sub PerformClick()
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent Click(Me, New RibbonControlEventArgs)
         End Sub
     End Class
 
