@@ -92,6 +92,8 @@ Public Class TranslateTests
 
     <Fact>
     Public Sub Slide_OnASavedOneSlideCopy()
+        ' The slide in view has slides before and after it.
+        IO.File.WriteAllText(Deck, Presentation(3, "view slide=2"))
         Dim s As Session = Start("BSR_SELECT=2")
         Answered(s, "TranslateBtn", DialogAnswerer.Click("Yes"))
         s.Close()
@@ -104,7 +106,7 @@ Public Class TranslateTests
     <Fact>
     Public Sub Slide_InPlaceAfterTheConfirmationOnlyTheCurrentSlide()
         Dim s As Session = Start("BSR_SELECT=2", "CREATE_NEW_SHEET=False")
-        Answered(s, "TranslateBtn", DialogAnswerer.Click("継続"))
+        Assert.Contains("元の文書は失われます", Answered(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
         Dim slides As String() = Text(s).Split({vbLf & "slide" & vbLf}, StringSplitOptions.None)
         s.Close()
         Assert.All(Translatable(slides(1)), Sub(l) Assert.DoesNotContain("[10]", l))
@@ -116,7 +118,7 @@ Public Class TranslateTests
         ' The second shape of slide 1, "Line 1a" line break "Line 1b", paragraph "Line 1c".
         IO.File.WriteAllText(Deck, Presentation(2, "view slide=1;shape=2;start=1;length=23"))
         Dim s As Session = Start("BSR_SELECT=3")
-        Answered(s, "TranslateBtn", DialogAnswerer.Click("継続"))
+        Assert.Contains("元の文書は失われます", Answered(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
         Dim result As String = Text(s)
         s.Close()
         Assert.Contains("| [10] Line 1a\v[10] Line 1b\r" & vbLf, result)
