@@ -54,12 +54,4 @@ Public MustInherit Class AddInTest
         s.Ribbon.OnLoad()
         Return s
     End Function
-
-    ''' <summary>Clicks the control, answering its dialogs in turn; gives what they showed.</summary>
-    Protected Shared Function Answered(session As Session, control As String, ParamArray answers() As Action(Of Form)) As List(Of String)
-        Using answerer As New DialogAnswerer(answers)
-            session.Click(control)
-            Return answerer.Seen
-        End Using
-    End Function
 End Class

@@ -6,12 +6,11 @@ Imports OfficeHost
 Public Class RibbonTests
     Inherits AddInTest
 
-    Private Const Machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\QUATEVEL\ExciteOffice"
 
     <Fact>
     Public Sub LoadAndClose_DefaultsAtFirstRunTablesFromTheEngineSettingsSaved()
         Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
-        Registry.SetValue(Machine, "TITLE", "Office Test")
+        Registry.SetValue(TestRegistry.Machine, "TITLE", "Office Test")
         Dim s As Session = Start()
         Assert.Equal("True", Registry.GetValue(Settings, "CREATE_NEW_BOOK", Nothing))
         Assert.Equal("Office Test", s.Controls().First(Function(c) c.Name = "COMPPJSVRAddin").Label)
@@ -33,9 +32,9 @@ Public Class RibbonTests
     <Fact>
     Public Sub TransMethodBtn_ChosenPairBecomesLabelAndSetting()
         Dim s As Session = Start()
-        Dim seen = Answered(s, "TransMethodBtn", DialogAnswerer.Choose(7, "OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(7, "OK"))
         Assert.Contains("日本語→韓国語", seen.Single())
-        Answered(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
         Assert.Equal("日本語→韓国語     ▼", s.Button("TransMethodBtn").Label)
         s.Close()
         Assert.Equal("8", Registry.GetValue(Settings, "CJJC_SELECT", Nothing))
@@ -44,8 +43,8 @@ Public Class RibbonTests
     <Fact>
     Public Sub BSRSelBtn_ChosenScopeBecomesLabelAndSetting()
         Dim s As Session = Start()
-        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(1, "OK"))
-        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(2, "キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(1, "OK"))
+        DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(2, "キャンセル"))
         Assert.Equal("シート翻訳▼", s.Button("BSRSelBtn").Label.Replace(" ", ""))
         s.Close()
         Assert.Equal("2", Registry.GetValue(Settings, "BSR_SELECT", Nothing))
@@ -54,7 +53,7 @@ Public Class RibbonTests
     <Fact>
     Public Sub EnvSettingBTN_OkKeepsChangesForTheNextLoadAndCancelDropsThem()
         Dim s As Session = Start()
-        Answered(s, "EnvSettingBTN", Sub(f)
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN", Sub(f)
                                          DirectCast(f.Controls("CreateSheet"), CheckBox).Checked = False
                                          f.Controls("EnglishFont").Text = "DejaVu Serif"
                                          DialogAnswerer.Click("OK")(f)
@@ -65,7 +64,7 @@ Public Class RibbonTests
 
         s = Start()
         Dim shown As Boolean
-        Answered(s, "EnvSettingBTN", Sub(f)
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN", Sub(f)
                                          shown = f.Controls("EnglishFont").Text = "DejaVu Serif"
                                          DirectCast(f.Controls("CreateSheet"), CheckBox).Checked = True
                                          DialogAnswerer.Click("キャンセル")(f)
@@ -82,25 +81,17 @@ Public Class RibbonTests
     <InlineData("TransStateBTN", "Characters translated:")>
     Public Sub EngineButtons_ShowTheEnginesMessage(control As String, message As String)
         Dim s As Session = Start()
-        Dim seen = Answered(s, control, DialogAnswerer.Click("OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, control, DialogAnswerer.Click("OK"))
         s.Close()
         Assert.Contains(message, seen.Single())
     End Sub
 
     <Fact>
     Public Sub RefReibunBTN_StartsTheToolTheMachineKeyNames()
-        Dim marker As String = IO.Path.Combine(Folder, "started")
-        IO.File.WriteAllText(IO.Path.Combine(Folder, "reibun.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
-        Process.Start("chmod", "+x " & IO.Path.Combine(Folder, "reibun.sh")).WaitForExit()
-        Registry.SetValue(Machine, "INSTPATH", Folder & "/")
-        Registry.SetValue(Machine, "FNBUNREI", "reibun.sh")
+        Dim marker As String = TestRegistry.SampleTool(Folder)
         Dim s As Session = Start()
         s.Click("RefReibunBTN")
         s.Close()
-        Dim deadline As Date = Now.AddSeconds(10)
-        Do Until IO.File.Exists(marker) OrElse Now > deadline
-            Threading.Thread.Sleep(100)
-        Loop
-        Assert.True(IO.File.Exists(marker))
+        Assert.True(TestRegistry.Appears(marker))
     End Sub
 End Class

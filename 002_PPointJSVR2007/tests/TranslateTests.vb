@@ -17,7 +17,7 @@ Public Class TranslateTests
         IO.File.WriteAllText(copy, "")
         Dim original As String = IO.File.ReadAllText(Deck)
         Dim s As Session = Start()
-        Dim seen = Answered(s, "TranslateBtn", DialogAnswerer.Click("Yes"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("Yes"))
         s.Close()
         ' The counter passes the name already taken.
         Dim saved As String = IO.File.ReadAllText(IO.Path.Combine(Folder, "deck_EJ2.txt"))
@@ -35,7 +35,7 @@ Public Class TranslateTests
     <Fact>
     Public Sub Presentation_InPlaceAfterTheConfirmation()
         Dim s As Session = Start("CREATE_NEW_BOOK=False")
-        Dim seen = Answered(s, "TranslateBtn", DialogAnswerer.Click("継続"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("継続"))
         Assert.Contains("元の文書は失われます", seen.Single())
         Assert.All(Translatable(Text(s)), Sub(l) Assert.Contains(" | [10] ", l))
         s.Close()
@@ -46,7 +46,7 @@ Public Class TranslateTests
     Public Sub Presentation_NeverSavedIsRefused()
         IO.File.WriteAllText(Deck, Presentation(2, "presentation untitled"))
         Dim s As Session = Start()
-        Dim seen = Answered(s, "TranslateBtn", DialogAnswerer.Click("OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("OK"))
         Assert.Contains("翻訳を実行する前に現在の文書を保管してください。", seen.Single())
         Assert.DoesNotContain("[10]", Text(s))
         s.Close()
@@ -95,7 +95,7 @@ Public Class TranslateTests
         ' The slide in view has slides before and after it.
         IO.File.WriteAllText(Deck, Presentation(3, "view slide=2"))
         Dim s As Session = Start("BSR_SELECT=2")
-        Answered(s, "TranslateBtn", DialogAnswerer.Click("Yes"))
+        DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("Yes"))
         s.Close()
         Dim saved As String = IO.File.ReadAllText(copy)
         Assert.Equal(1, saved.Split(CChar(vbLf)).Count(Function(l) l = "slide"))
@@ -106,7 +106,7 @@ Public Class TranslateTests
     <Fact>
     Public Sub Slide_InPlaceAfterTheConfirmationOnlyTheCurrentSlide()
         Dim s As Session = Start("BSR_SELECT=2", "CREATE_NEW_SHEET=False")
-        Assert.Contains("元の文書は失われます", Answered(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
+        Assert.Contains("元の文書は失われます", DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
         Dim slides As String() = Text(s).Split({vbLf & "slide" & vbLf}, StringSplitOptions.None)
         s.Close()
         Assert.All(Translatable(slides(1)), Sub(l) Assert.DoesNotContain("[10]", l))
@@ -118,7 +118,7 @@ Public Class TranslateTests
         ' The second shape of slide 1, "Line 1a" line break "Line 1b", paragraph "Line 1c".
         IO.File.WriteAllText(Deck, Presentation(2, "view slide=1;shape=2;start=1;length=23"))
         Dim s As Session = Start("BSR_SELECT=3")
-        Assert.Contains("元の文書は失われます", Answered(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
+        Assert.Contains("元の文書は失われます", DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("継続")).Single())
         Dim result As String = Text(s)
         s.Close()
         Assert.Contains("| [10] Line 1a\v[10] Line 1b\r" & vbLf, result)

@@ -19,6 +19,14 @@ Public Class DialogAnswerer
         timer.Start()
     End Sub
 
+    ''' <summary>Clicks a ribbon control with these answers ready; gives what each dialog showed.</summary>
+    Public Shared Function ClickAnswering(session As OfficeHost.Session, control As String, ParamArray answers() As Action(Of Form)) As List(Of String)
+        Using answerer As New DialogAnswerer(answers)
+            session.Click(control)
+            Return answerer.Seen
+        End Using
+    End Function
+
     ''' <summary>Answers the form of this class name each time it is shown, modal or not.</summary>
     Public Sub OnForm(formName As String, answer As Action(Of Form))
         named(formName) = answer

@@ -7,7 +7,6 @@ Public Class RibbonTests
     Implements IDisposable
 
     Private Const Settings As String = "HKEY_CURRENT_USER\Software\Quatevel\ExciteOffice\EXCEL"
-    Private Const Machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\QUATEVEL\ExciteOffice"
     Private ReadOnly book As String = IO.Path.GetTempFileName()
 
     Public Sub New()
@@ -26,17 +25,10 @@ Public Class RibbonTests
         Return s
     End Function
 
-    Private Function Answered(session As Session, control As String, ParamArray answers() As Action(Of Form)) As List(Of String)
-        Using answerer As New DialogAnswerer(answers)
-            session.Click(control)
-            Return answerer.Seen
-        End Using
-    End Function
-
     <Fact>
     Public Sub Load_WritesDefaultsAtFirstRunAndFillsTheRibbonFromTheEngine()
         Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
-        Registry.SetValue(Machine, "TITLE", "Office Test")
+        Registry.SetValue(TestRegistry.Machine, "TITLE", "Office Test")
         Dim s As Session = Start()
         Assert.Equal("True", Registry.GetValue(Settings, "CREATE_NEW_BOOK", Nothing))
         Assert.Equal("Office Test", s.Controls().First(Function(c) c.Name = "COMJSVRAddin").Label)
@@ -58,10 +50,10 @@ Public Class RibbonTests
     <Fact>
     Public Sub TransMethodBtn_ChosenPairBecomesLabelAndSetting()
         Dim s As Session = Start()
-        Dim seen = Answered(s, "TransMethodBtn", DialogAnswerer.Choose(3, "OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(3, "OK"))
         Assert.Contains("日本語→中国語(簡)", seen.Single())
         Assert.Equal("日本語→中国語(簡)▼", s.Button("TransMethodBtn").Label)
-        Answered(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
         Assert.Equal("日本語→中国語(簡)▼", s.Button("TransMethodBtn").Label)
         s.Close()
         Assert.Equal("4", Registry.GetValue(Settings, "CJJC_SELECT", Nothing))
@@ -70,9 +62,9 @@ Public Class RibbonTests
     <Fact>
     Public Sub BSRSelBtn_ChosenScopeBecomesLabelAndSetting()
         Dim s As Session = Start()
-        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(2, "OK"))
+        DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(2, "OK"))
         Assert.Equal("範囲指定翻訳▼", s.Button("BSRSelBtn").Label.Replace(" ", ""))
-        Answered(s, "BSRSelBtn", DialogAnswerer.Choose(1, "キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(1, "キャンセル"))
         s.Close()
         Assert.Equal("3", Registry.GetValue(Settings, "BSR_SELECT", Nothing))
     End Sub
@@ -88,7 +80,7 @@ Public Class RibbonTests
                                   DialogAnswerer.Click(button)(f)
                               End Sub
                    End Function
-        Answered(s, "EnvSettingBTN_New", edit("IPAGothic", "OK"))
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN_New", edit("IPAGothic", "OK"))
         s.Close()
         Assert.Equal("False", Registry.GetValue(Settings, "CREATE_NEW_BOOK", Nothing))
         Assert.Equal("True", Registry.GetValue(Settings, "SELECTION_TO_CLIPBOARD", Nothing))
@@ -96,7 +88,7 @@ Public Class RibbonTests
 
         s = Start()
         Dim shown As Boolean
-        Answered(s, "EnvSettingBTN_New", Sub(f)
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN_New", Sub(f)
                                              shown = f.Controls("SJISFont").Text = "IPAGothic" AndAlso Not DirectCast(f.Controls("CreateBook"), CheckBox).Checked
                                              DirectCast(f.Controls("CreateBook"), CheckBox).Checked = True
                                              DialogAnswerer.Click("キャンセル")(f)
@@ -113,7 +105,7 @@ Public Class RibbonTests
     <InlineData("TransStateBTN", "Characters translated:")>
     Public Sub EngineButtons_ShowTheEnginesMessage(control As String, message As String)
         Dim s As Session = Start()
-        Dim seen = Answered(s, control, DialogAnswerer.Click("OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, control, DialogAnswerer.Click("OK"))
         s.Close()
         Assert.Contains(message, seen.Single())
     End Sub
@@ -121,18 +113,10 @@ Public Class RibbonTests
     <Fact>
     Public Sub RefReibunBTN_StartsTheToolTheMachineKeyNames()
         Dim dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
-        Dim marker As String = IO.Path.Combine(dir, "started")
-        IO.File.WriteAllText(IO.Path.Combine(dir, "reibun.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
-        Process.Start("chmod", "+x " & IO.Path.Combine(dir, "reibun.sh")).WaitForExit()
-        Registry.SetValue(Machine, "INSTPATH", dir & "/")
-        Registry.SetValue(Machine, "FNBUNREI", "reibun.sh")
+        Dim marker As String = TestRegistry.SampleTool(dir)
         Dim s As Session = Start()
         s.Click("RefReibunBTN")
         s.Close()
-        Dim deadline As Date = Now.AddSeconds(10)
-        Do Until IO.File.Exists(marker) OrElse Now > deadline
-            Threading.Thread.Sleep(100)
-        Loop
-        Assert.True(IO.File.Exists(marker))
+        Assert.True(TestRegistry.Appears(marker))
     End Sub
 End Class

@@ -7,6 +7,8 @@ Imports System.Windows.Forms
 
 Public NotInheritable Class TestRegistry
     Public Shared ReadOnly Folder As String = Prepare()
+    ''' <summary>The machine key the add-ins read their installation from.</summary>
+    Public Const Machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\QUATEVEL\ExciteOffice"
 
     Private Shared Function Prepare() As String
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "registry-" & Guid.NewGuid().ToString("N"))
@@ -16,6 +18,26 @@ Public NotInheritable Class TestRegistry
             handler.GetField(store & "_store", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, IO.Path.Combine(dir, store))
         Next
         Return dir
+    End Function
+
+    ''' <summary>Points the machine key's INSTPATH and FNBUNREI at a script in folder that leaves the
+    ''' returned marker file when it runs.</summary>
+    Public Shared Function SampleTool(folder As String) As String
+        Dim marker As String = IO.Path.Combine(folder, "started")
+        IO.File.WriteAllText(IO.Path.Combine(folder, "reibun.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
+        Process.Start("chmod", "+x " & IO.Path.Combine(folder, "reibun.sh")).WaitForExit()
+        Registry.SetValue(Machine, "INSTPATH", folder & "/")
+        Registry.SetValue(Machine, "FNBUNREI", "reibun.sh")
+        Return marker
+    End Function
+
+    ''' <summary>Whether the marker file appears within ten seconds.</summary>
+    Public Shared Function Appears(marker As String) As Boolean
+        Dim deadline As Date = Now.AddSeconds(10)
+        Do Until IO.File.Exists(marker) OrElse Now > deadline
+            Threading.Thread.Sleep(100)
+        Loop
+        Return IO.File.Exists(marker)
     End Function
 
     ''' <summary>Empties both hives of this run's registry and the clipboard.</summary>

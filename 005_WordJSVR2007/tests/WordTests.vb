@@ -8,7 +8,6 @@ Public Class WordTests
     Implements IDisposable
 
     Private Const Settings As String = "HKEY_CURRENT_USER\Software\Quatevel\ExciteOffice\Word"
-    Private Const Machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\QUATEVEL\ExciteOffice"
     Private ReadOnly dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
     Private ReadOnly doc As String = IO.Path.Combine(dir, "doc.txt")
 
@@ -47,13 +46,6 @@ Public Class WordTests
         Return s
     End Function
 
-    Private Function Answered(session As Session, control As String, ParamArray answers() As Action(Of Form)) As List(Of String)
-        Using answerer As New DialogAnswerer(answers)
-            session.Click(control)
-            Return answerer.Seen
-        End Using
-    End Function
-
     Private Shared Function Text(session As Session) As String
         Return session.App.ToText()
     End Function
@@ -82,7 +74,7 @@ Public Class WordTests
     <Fact>
     Public Sub Load_WritesDefaultsAtFirstRunAndFillsTheRibbonFromTheEngine()
         Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
-        Registry.SetValue(Machine, "TITLE", "Office Test")
+        Registry.SetValue(TestRegistry.Machine, "TITLE", "Office Test")
         IO.File.WriteAllText(doc, "p 本文" & vbLf)
         Dim s As New Session(GetType(ThisAddIn).Assembly.Location, doc)
         s.Ribbon.OnLoad()
@@ -103,9 +95,9 @@ Public Class WordTests
     <Fact>
     Public Sub TransMethodBtn_ChosenPairBecomesLabelAndSetting()
         Dim s As Session = Start("p 本文" & vbLf)
-        Answered(s, "TransMethodBtn", DialogAnswerer.Choose(3, "OK"))
+        DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(3, "OK"))
         Assert.Equal("日本語→中国語(簡)▼", s.Button("TransMethodBtn").Label)
-        Answered(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "TransMethodBtn", DialogAnswerer.Choose(0, "キャンセル"))
         Assert.Equal("日本語→中国語(簡)▼", s.Button("TransMethodBtn").Label)
         s.Close()
         Assert.Equal("4", Registry.GetValue(Settings, "CJJC_SELECT", Nothing))
@@ -114,12 +106,12 @@ Public Class WordTests
     <Fact>
     Public Sub EnvSettingBTN_OkKeepsChangesAndCancelDropsThem()
         Dim s As Session = Start("p 本文" & vbLf)
-        Answered(s, "EnvSettingBTN", Sub(f)
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN", Sub(f)
                                          DirectCast(f.Controls("CreateBook"), CheckBox).Checked = False
                                          f.Controls("SJISFont").Text = "IPAGothic"
                                          DialogAnswerer.Click("OK")(f)
                                      End Sub)
-        Answered(s, "EnvSettingBTN", Sub(f)
+        DialogAnswerer.ClickAnswering(s, "EnvSettingBTN", Sub(f)
                                          DirectCast(f.Controls("CreateBook"), CheckBox).Checked = True
                                          DialogAnswerer.Click("キャンセル")(f)
                                      End Sub)
@@ -135,26 +127,18 @@ Public Class WordTests
     <InlineData("TransStateBTN", "Characters translated:")>
     Public Sub EngineButtons_ShowTheEnginesMessage(control As String, message As String)
         Dim s As Session = Start("p 本文" & vbLf)
-        Dim seen = Answered(s, control, DialogAnswerer.Click("OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, control, DialogAnswerer.Click("OK"))
         s.Close()
         Assert.Contains(message, seen.Single())
     End Sub
 
     <Fact>
     Public Sub RefReibunBTN_StartsTheToolTheMachineKeyNames()
-        Dim marker As String = IO.Path.Combine(dir, "started")
-        IO.File.WriteAllText(IO.Path.Combine(dir, "reibun.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
-        Process.Start("chmod", "+x " & IO.Path.Combine(dir, "reibun.sh")).WaitForExit()
-        Registry.SetValue(Machine, "INSTPATH", dir & "/")
-        Registry.SetValue(Machine, "FNBUNREI", "reibun.sh")
+        Dim marker As String = TestRegistry.SampleTool(dir)
         Dim s As Session = Start("p 本文" & vbLf)
         s.Click("RefReibunBTN")
         s.Close()
-        Dim deadline As Date = Now.AddSeconds(10)
-        Do Until IO.File.Exists(marker) OrElse Now > deadline
-            Threading.Thread.Sleep(100)
-        Loop
-        Assert.True(IO.File.Exists(marker))
+        Assert.True(TestRegistry.Appears(marker))
     End Sub
 
     <Fact>
@@ -162,7 +146,7 @@ Public Class WordTests
         Dim s As Session = Start(Full)
         ' An earlier copy keeps its name: the new one takes the next number.
         IO.File.WriteAllText(IO.Path.Combine(dir, "doc_EJ1.txt"), "p 先の訳" & vbLf)
-        Dim seen = Answered(s, "ALLTransBTN", DialogAnswerer.Click("Yes"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "ALLTransBTN", DialogAnswerer.Click("Yes"))
         Assert.Contains("doc_EJ2.txt", seen.Single())
         Dim copy As String = IO.File.ReadAllText(IO.Path.Combine(dir, "doc_EJ2.txt"))
         For Each piece In {"見出し一", "本文一", "脚注一", "文末一", "コメント一", "です。", "セル四", "表二右", "見出し二", "コメント二",
@@ -176,7 +160,7 @@ Public Class WordTests
         Assert.StartsWith("side by side: doc_EJ2.txt | doc.txt", Text(s))
 
         ' Answering No makes no copy and translates nothing.
-        Answered(s, "ALLTransBTN", DialogAnswerer.Click("No"))
+        DialogAnswerer.ClickAnswering(s, "ALLTransBTN", DialogAnswerer.Click("No"))
         Assert.Equal(3, IO.Directory.GetFiles(dir).Length)
         s.Close()
     End Sub
@@ -184,9 +168,9 @@ Public Class WordTests
     <Fact>
     Public Sub ALLTransBTN_TranslatesInPlaceOnlyAfterTheConfirmation()
         Dim s As Session = Start(Full, createBook:="False")
-        Answered(s, "ALLTransBTN", DialogAnswerer.Click("キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "ALLTransBTN", DialogAnswerer.Click("キャンセル"))
         Assert.DoesNotContain("[10]", Text(s))
-        Answered(s, "ALLTransBTN", DialogAnswerer.Click("継続"))
+        DialogAnswerer.ClickAnswering(s, "ALLTransBTN", DialogAnswerer.Click("継続"))
         Dim result As String = Text(s)
         Assert.Contains("p {fefont=ＭＳ 明朝;felang=1041:[10] 本文二}{fn:{fefont=ＭＳ 明朝;felang=1041:[10] 脚注二}}", result)
         Assert.Contains("footer {fefont=ＭＳ 明朝;felang=1041:[10] フッター一}¶{fefont=ＭＳ 明朝;felang=1041:[10] フッター二}", result)
@@ -198,8 +182,8 @@ Public Class WordTests
     Public Sub Translations_RefusedWhenTheEngineCannotStartThePair()
         Dim s As Session = Start("p 本文" & vbLf & "select 0 2" & vbLf, createBook:="False")
         Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
-        Assert.Empty(Answered(s, "ALLTransBTN"))
-        Assert.Empty(Answered(s, "SelTransBTN"))
+        Assert.Empty(DialogAnswerer.ClickAnswering(s, "ALLTransBTN"))
+        Assert.Empty(DialogAnswerer.ClickAnswering(s, "SelTransBTN"))
         Assert.DoesNotContain("[10]", Text(s))
         s.Close()
     End Sub
@@ -222,9 +206,9 @@ Public Class WordTests
     Public Sub SelTransBTN_ReplacesTheSelectedParagraphsAfterTheConfirmation()
         Const Three As String = "p 一つ目の段落" & vbLf & "p 二つ目{pic}の段落" & vbLf & "p 三つ目の段落" & vbLf & "select 2 12" & vbLf
         Dim s As Session = Start(Three)
-        Answered(s, "SelTransBTN", DialogAnswerer.Click("キャンセル"))
+        DialogAnswerer.ClickAnswering(s, "SelTransBTN", DialogAnswerer.Click("キャンセル"))
         Assert.DoesNotContain("[10]", Text(s))
-        Answered(s, "SelTransBTN", DialogAnswerer.Click("継続"))
+        DialogAnswerer.ClickAnswering(s, "SelTransBTN", DialogAnswerer.Click("継続"))
         Assert.Contains("p {fefont=ＭＳ 明朝;felang=1041:[10] 一つ目の段落}" & vbLf & "p {fefont=ＭＳ 明朝;felang=1041:[10] 二つ目}{pic}{fefont=ＭＳ 明朝;felang=1041:[10] の}段落" & vbLf & "p 三つ目の段落", Text(s))
         s.Close()
     End Sub
@@ -232,7 +216,7 @@ Public Class WordTests
     <Fact>
     Public Sub SelTransBTN_WithSelToClipboardLeavesTheResultOnTheClipboard()
         Dim s As Session = Start("p 一つ目の段落" & vbLf & "p 二つ目の段落" & vbLf & "select 0 10" & vbLf, toClipboard:="True")
-        Dim seen = Answered(s, "SelTransBTN", DialogAnswerer.Click("OK"))
+        Dim seen = DialogAnswerer.ClickAnswering(s, "SelTransBTN", DialogAnswerer.Click("OK"))
         Assert.Contains("翻訳完了", seen.Single())
         Assert.Equal("[10] 一つ目の段落" & vbCrLf & "[10] 二つ目", Clipboard.GetText())
         Assert.DoesNotContain("[10]", Text(s))
