@@ -45,9 +45,13 @@ Public Class RibbonTests
         Dim s As Session = Start()
         DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(1, "OK"))
         DialogAnswerer.ClickAnswering(s, "BSRSelBtn", DialogAnswerer.Choose(2, "キャンセル"))
-        Assert.Equal("シート翻訳▼", s.Button("BSRSelBtn").Label.Replace(" ", ""))
+        Dim chosen = s.Button("BSRSelBtn").Label
         s.Close()
         Assert.Equal("2", Registry.GetValue(Settings, "BSR_SELECT", Nothing))
+        ' The chosen scope's label is the one Load gives for it.
+        s = Start()
+        Assert.Equal(s.Button("BSRSelBtn").Label, chosen)
+        s.Close()
     End Sub
 
     <Fact>

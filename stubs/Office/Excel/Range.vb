@@ -54,7 +54,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function Address() As String
             Dim a = "$" & ColumnName(Col1) & "$" & Row1
-            If Count = 1 Then Return a
+            If Row1 = Row2 AndAlso Col1 = Col2 Then Return a
             Return a & ":$" & ColumnName(Col2) & "$" & Row2
         End Function
 
