@@ -16,7 +16,7 @@ Partial Public Class PPointJSV82007Ribbon
 #Region " Private Declarations and Functions "
     '<------------------------------------
     Private Declare Function FindWindow Lib "USER32.DLL" _
-            Alias "FindWindow" (ByVal lpClassName As String, _
+            Alias "FindWindowA" (ByVal lpClassName As String, _
                                 <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
 
 

@@ -9,7 +9,7 @@ Partial Public Class ExcelJSV82007Ribon
     ''' Gives the handle of a top-level window with the given class name, or zero if there is none.
     ''' Passing Nothing for the title matches any title.
     ''' </summary>
-    Private Declare Function FindWindow Lib "USER32.DLL" Alias "FindWindow" (ByVal lpClassName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
+    Private Declare Function FindWindow Lib "USER32.DLL" Alias "FindWindowA" (ByVal lpClassName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
 
     ''' <summary>
     ''' The settings are saved before the JSWord session is ended. Any error jumps to L0 and ends

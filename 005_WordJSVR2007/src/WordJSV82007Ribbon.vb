@@ -7,7 +7,7 @@ Imports COMJSV8EnvDialog
 
 Partial Public Class WordJSV82007Ribbon
 
-    Private Declare Function FindWindow Lib "USER32.DLL" (ByVal lpClassName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
+    Private Declare Function FindWindow Lib "USER32.DLL" Alias "FindWindowA" (ByVal lpClassName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
 
     ''' <summary>
     ''' Settings are saved before JSWordEnd runs. With On Error GoTo, a failure in RegSave jumps

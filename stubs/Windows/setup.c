@@ -107,13 +107,6 @@ void BaseCloseDialog(void *dlg)
     CallDefaultHandler(dlg);
 }
 
-/* Every dialog has the class "#32770" and no title. */
-struct wnd *FindWindowA(const char *cls, const char *title)
-{
-    if ((cls && strcmp(cls, "#32770")) || (title && *title)) return 0;
-    return dialogs;
-}
-
 void *WindowFromHandle(struct wnd *h) { return h ? h->owner : 0; }
 
 int WindowMessageBox(void *wnd, const char *text, const char *caption, unsigned type)

@@ -1,4 +1,4 @@
-/* Stand-in for USER32's FindWindow and PostMessageA as the add-ins call them (reached through
+/* Stand-in for USER32's FindWindowA and PostMessageA as the add-ins call them (reached through
  * the <dllmap> for USER32.DLL/user32 in each add-in's .dll.config). The calling process is the
  * Office application: each class name looked up names one main window of it, numbered in the
  * order of first lookup; PostMessageA queues the message on that window. */
@@ -10,7 +10,7 @@ struct message { int msg, wParam; long lParam; };
 static struct window { char cls[64]; int count; struct message queue[MAX_QUEUE]; } windows[MAX_WINDOWS];
 static int nwindows;
 
-void *FindWindow(const char *lpClassName, const char *lpWindowName)
+void *FindWindowA(const char *lpClassName, const char *lpWindowName)
 {
     int i;
     if (!lpClassName) return 0;
