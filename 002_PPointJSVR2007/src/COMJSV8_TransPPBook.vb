@@ -54,8 +54,8 @@ Module COMJSV8_TransPPBook
             TransBook = -1
             Exit Function
         End If
-        ' Errors from here up to the slide loop go to TransBookErr. That handler closes and
-        ' returns -1 without saving.
+        ' Errors from here up to the slide loop, a refused copy and a cancel go to TransBookErr. That
+        ' handler closes and returns -1 without saving.
         On Error GoTo TransBookErr
         valStr = ""
         If bBatch = False Then
@@ -64,14 +64,12 @@ Module COMJSV8_TransPPBook
                 ' Copy mode: the original stays as it is and work moves to the new file opened by
                 ' CopyPasteAll.
                 If CopyPasteAll(s) = False Then
-                    TransBook = -1
-                    Exit Function
+                    GoTo TransBookErr
                 End If
             ElseIf regDataNew.bDisplayAlert = True Then
                 dlgAssert.ShowDialog()
                 If gbCanceled = True Then
-                    TransBook = -1
-                    Exit Function
+                    GoTo TransBookErr
                 End If
             End If
         End If
@@ -655,7 +653,7 @@ TransBook_err:
         TransBook = 0
         Exit Function
 TransBookErr:
-        ' Setup failure: the engine is closed and the state released, and nothing is saved.
+        ' Setup failure or cancel: the engine is closed and the state released, and nothing is saved.
         ret = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
         ret2 = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Get", "MutexTrans", 0)
         TransBook = -1

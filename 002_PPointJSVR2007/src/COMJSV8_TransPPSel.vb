@@ -37,8 +37,7 @@ Public Function JSVRSelTrans() As Long
     On Error GoTo errbis
 
     If Not (oPPoint.ActiveWindow.Selection.Type = PowerPoint.PpSelectionType.ppSelectionText) Then    '不是PowerPoint的文本内容
-        JSVRSelTrans = -1   '其它错误,退出
-        Exit Function
+        GoTo err   '其它错误,退出
 
     End If
     ' The confirmation is asked only when the slide text will be replaced, since clipboard mode
@@ -47,8 +46,7 @@ Public Function JSVRSelTrans() As Long
         If regDataNew.bDisplayAlert = True Then
             oAssertDialog.ShowDialog()
             If gbCanceled = True Then  '用户按取消键
-                JSVRSelTrans = -1
-                Exit Function
+                GoTo err
             End If
         End If
     End If

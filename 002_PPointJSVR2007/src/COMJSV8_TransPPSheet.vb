@@ -58,14 +58,15 @@ Module COMJSV8_TransPPSheet
             '////////////////////////////////////end0020
             Return -1
         End If
-        ' An error while creating the copy or showing the dialog ends at ender, which returns -1.
+        ' An error while creating the copy or showing the dialog, a refused copy and a cancel end at
+        ' ender, which returns -1.
         On Error GoTo ender
         strSaveFullName = ""
         ' With bCreateSheet set, translation works on a saved copy that holds only this slide.
         ' Otherwise the open presentation itself is changed.
         If regDataNew.bCreateSheet Then
             If CopyPaste(strSaveFullName) = False Then
-                Return -1
+                GoTo ender
             End If
         Else       '片面翻訳モード
             ' When working in place, the user may be warned first. Cancelling that dialog sets
@@ -73,7 +74,7 @@ Module COMJSV8_TransPPSheet
             If regDataNew.bDisplayAlert Then
                 objAssertDialog.ShowDialog()
                 If gbCanceled Then
-                    Return -1
+                    GoTo ender
                 End If
             End If
         End If
@@ -753,8 +754,8 @@ GSOuter:
             oPPoint.ActivePresentation.Save()
         End If
         Return 0
-' The engine reported failure. The same cleanup runs as at the finish, but nothing is saved and -1
-' is returned.
+' The engine reported failure, or the copy or the warning stopped the run. The same cleanup runs
+' as at the finish, but nothing is saved and -1 is returned.
 qq:     '20101002 ex
 ender:
         ret = JSWordClose(L_Select(regDataNew.nCJJC_Sel))       '/////////////////////////////////////////////////////20090804 add

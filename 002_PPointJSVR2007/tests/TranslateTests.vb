@@ -126,6 +126,23 @@ Public Class TranslateTests
         Assert.Equal(2, Translatable(result).Where(Function(l) l.Contains("[10]")).Count())
     End Sub
 
+    <Theory>
+    <InlineData("No", "view slide=2", "BSR_SELECT=1")>
+    <InlineData("キャンセル", "view slide=2", "CREATE_NEW_BOOK=False")>
+    <InlineData("No", "view slide=2", "BSR_SELECT=2")>
+    <InlineData("キャンセル", "view slide=2", "BSR_SELECT=2", "CREATE_NEW_SHEET=False")>
+    <InlineData("キャンセル", "view slide=1;shape=2;start=1;length=7", "BSR_SELECT=3")>
+    <InlineData(Nothing, "view slide=2", "BSR_SELECT=3")>
+    Public Sub EachModeStoppedBeforeTranslatingReleasesTheTranslationState(answer As String, view As String, ParamArray settings() As String)
+        ' Declined copy, cancelled warning, or (no answer) a selection that is not text.
+        IO.File.WriteAllText(Deck, Presentation(2, view))
+        Dim s As Session = Start(settings)
+        DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click(answer))
+        Assert.DoesNotContain("[10]", Text(s))
+        Assert.Equal(0, EngineState.Take("MutexTrans"))
+        s.Close()
+    End Sub
+
     <Fact>
     Public Sub Selection_ToTheClipboardWithTheCompletionMessage()
         IO.File.WriteAllText(Deck, Presentation(2, "view slide=2;shape=1;start=1;length=15"))
