@@ -542,12 +542,13 @@ COM_CATCH_LABEL:
         lngLen = Len(strName)
         ' Scans from the end and stops at position 2, so a leading dot as in ".pptx" is not taken
         ' as the extension. Example: "report.v2.pptx" has dots at 7 and 10, and the scan stops at
-        ' 10.
+        ' 10. With no dot the whole name is the base and the extension is empty.
         For lngDot = lngLen To 2 Step -1
             If Mid(strName, lngDot, 1) = "." Then
                 Exit For
             End If
         Next lngDot
+        If lngDot = 1 Then lngDot = lngLen + 1
         ' Keeps the dot: 14 - 10 + 1 = 5 characters gives ".pptx".
         strExitName = Right(strName, lngLen - lngDot + 1)
 

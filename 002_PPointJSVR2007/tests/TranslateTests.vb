@@ -33,6 +33,17 @@ Public Class TranslateTests
     End Sub
 
     <Fact>
+    Public Sub Presentation_NamedWithoutExtensionKeepsItsNameInTheCopy()
+        Dim name As String = IO.Path.Combine(Folder, "deck")
+        IO.File.Move(Deck, name)
+        Dim s As New Session(GetType(ThisAddIn).Assembly.Location, name)
+        s.Ribbon.OnLoad()
+        Assert.Contains("訳文ファイル: " & Folder & "\deck_EJ1", DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("Yes")).Single())
+        s.Close()
+        Assert.Contains("| [10] Text 1a", IO.File.ReadAllText(name & "_EJ1"))
+    End Sub
+
+    <Fact>
     Public Sub Presentation_InPlaceAfterTheConfirmation()
         Dim s As Session = Start("CREATE_NEW_BOOK=False")
         Dim seen = DialogAnswerer.ClickAnswering(s, "TranslateBtn", DialogAnswerer.Click("継続"))
