@@ -32,9 +32,9 @@ Public Function JSVRSelTrans() As Long
         JSVRSelTrans = -1   '其它错误,退出
         Exit Function
     End If
-    ' From here errors jump to errbis, which is also the normal exit: it closes the engine,
-    ' releases MutexTrans and returns 0.
-    On Error GoTo errbis
+    ' From here errors and failed engine calls jump to err, which closes the engine, releases
+    ' MutexTrans and returns -1. errbis is the normal exit: it does the same and returns 0.
+    On Error GoTo err
 
     If Not (oPPoint.ActiveWindow.Selection.Type = PowerPoint.PpSelectionType.ppSelectionText) Then    '不是PowerPoint的文本内容
         GoTo err   '其它错误,退出
@@ -66,7 +66,7 @@ Public Function JSVRSelTrans() As Long
 
                 If bCliped Then '是否清贴板成功
                 Else
-                    GoTo errbis    '其它错误,退出
+                    GoTo err    '其它错误,退出
                 End If
             Else
                 Dim nParagraphsCount As Integer
@@ -82,7 +82,7 @@ Public Function JSVRSelTrans() As Long
                         Dim ncharacterCount As Integer
                         ncharacterCount = .TextRange.Paragraphs(i).Lines(j).Characters.Count
                         Dim nLastchar As Integer
-                        nLastchar = Asc(.TextRange.Paragraphs(i).Lines(j).Characters(ncharacterCount, 1).Text)
+                        If ncharacterCount > 0 Then nLastchar = Asc(.TextRange.Paragraphs(i).Lines(j).Characters(ncharacterCount, 1).Text)
                         If nLastchar = 11 Then  '如果发现有11
                             bTransFinish = True
                             GoTo exitAll
@@ -101,7 +101,7 @@ exitAll:
                             Dim ncharacterCount As Integer
                             ncharacterCount = .TextRange.Paragraphs(i).Lines(j).Characters.Count
                             Dim nLastchar As Integer
-                            nLastchar = Asc(.TextRange.Paragraphs(i).Lines(j).Characters(ncharacterCount, 1).Text)
+                            If ncharacterCount > 0 Then nLastchar = Asc(.TextRange.Paragraphs(i).Lines(j).Characters(ncharacterCount, 1).Text)
                             ' A trailing 13, 11 or 10 is left out of the copied span so the break
                             ' survives the paste. A line holding only a break drops to 0 and is
                             ' skipped.
@@ -123,7 +123,7 @@ exitAll:
                                     ' cannot pick up this line's translation.
                                     My.Computer.Clipboard.Clear()
                                 Else
-                                    GoTo errbis
+                                    GoTo err
                                 End If
                             End If
                         Next j
@@ -139,7 +139,7 @@ exitAll:
                         .TextRange.Text = My.Computer.Clipboard.GetText
                         My.Computer.Clipboard.Clear()
                     Else
-                        GoTo errbis
+                        GoTo err
                     End If
                 End If
             End If
@@ -209,14 +209,16 @@ Function RGItemCall(ByVal s As PowerPoint.Shape) As Boolean
                 nParagraphsCount = tRange.Paragraphs.Count
                 For j = 1 To nParagraphsCount
                     ' Each paragraph takes its own round trip through the engine, and its Text is
-                    ' replaced with the translation.
+                    ' replaced with the translation, unless it goes to the clipboard.
                     lRet = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Set", "ClipTransInvoke", 1)
                     tRange.Paragraphs(j).Copy()
                     Dim lCopylen As Long
                     lCopylen = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 4)
                     If lCopylen > 0 Then    '清贴板成功
-                        tRange.Paragraphs(j).Text = My.Computer.Clipboard.GetText()
-                        My.Computer.Clipboard.Clear()
+                        If regDataNew.bSelToClipboard = False Then
+                            tRange.Paragraphs(j).Text = My.Computer.Clipboard.GetText()
+                            My.Computer.Clipboard.Clear()
+                        End If
                     Else
                         My.Computer.Clipboard.Clear()
                         GoTo err
