@@ -502,10 +502,10 @@ COM_CATCH_LABEL:
 
         'レジストリ読込み
         ' UseLanguage
+        ' "1" when the value is absent or empty.
         strRegValue = "1"
-        ' The preset "1" is replaced by whatever the read returns, unless the read raises an
-        ' error. Val turns an empty result into 0.
         bolRet = JL4RegReadString("UseLanguage", strRegValue, HKEY_CURRENT_USER, REGENTRY)
+        If bolRet = False Then strRegValue = "1"
         GetTranslateType = Val(strRegValue)
     End Function
 

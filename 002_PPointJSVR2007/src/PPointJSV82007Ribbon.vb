@@ -677,6 +677,7 @@ ExitLoad:
             regDataNew.nCJJC_Sel = nCJ_JCSel
             TransMethodBtn.Label = L_Select_Str(nCJ_JCSel) & "▼"
         End If
+        infTMSelDialog.Dispose()
 OverErr:
     End Sub
 
@@ -729,6 +730,7 @@ OverErr:
 
 
         inf1.ShowDialog() ' 翻訳設定ダイアログ呼び出し
+        inf1.Dispose()
 
 OverErr:
     End Sub
