@@ -502,7 +502,7 @@ COM_CATCH_LABEL:
 
         'レジストリ読込み
         ' UseLanguage
-        ' "1" when the value is absent or empty.
+        ' 1 when the key or value is missing or empty.
         strRegValue = "1"
         bolRet = JL4RegReadString("UseLanguage", strRegValue, HKEY_CURRENT_USER, REGENTRY)
         If bolRet = False Then strRegValue = "1"

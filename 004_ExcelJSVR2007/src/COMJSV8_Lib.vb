@@ -426,6 +426,7 @@ L0:
 
         rslt = "1"
         retCode = JL4RegReadString("UseLanguage", rslt, HKEY_CURRENT_USER, REGENTRY_TITLE)
+        If retCode = False Then rslt = "1"
         GetTranslateType = CInt(Val(rslt))
     End Function
 

@@ -379,10 +379,10 @@ PG_ERR:
         On Error Resume Next
         Dim w_ret As Boolean
         Dim w_Trtype As String
-        ' This default survives only an exception. A missing key or value empties w_Trtype, and
-        ' Val then returns 0.
+        ' 1 when the key or value is missing or empty.
         w_Trtype = "1"
         w_ret = JL4RegReadString("UseLanguage", w_Trtype, HKEY_CURRENT_USER, REGENTRY)
+        If w_ret = False Then w_Trtype = "1"
         GetTranslateType = Val(w_Trtype)
 
     End Function
