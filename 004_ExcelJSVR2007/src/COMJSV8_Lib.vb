@@ -541,6 +541,7 @@ L0:
                 End If
             End If
         Next
+        Return True
 L0:
 L1:
         TransTextBox = False

@@ -118,14 +118,16 @@ Module JSV8TransCJBook
                         oExcel.Application.ScreenUpdating = True
                     End If
                     MsgBox("ブック翻訳に失敗しました。", MsgBoxStyle.OkOnly, "アドイン翻訳")
-                    Exit Sub
+                    l = -1
+                    GoTo JSV8TransCJBook_EXIT
                 End Try
 
             Else
                 If regDataNew.bDisplayAlert Then
                     objDialog.ShowDialog()
                     If gbCanceled Then
-                        Exit Sub
+                        l = -1
+                        GoTo JSV8TransCJBook_EXIT
                     End If
                     oBook = oExcel.ActiveWorkbook
                 Else
@@ -213,6 +215,7 @@ Module JSV8TransCJBook
             oExcel.Worksheets.Item(strSheetname).Activate()
         End If
 
+JSV8TransCJBook_EXIT:
         JSWordClose(L_Select(regDataNew.nCJJC_Sel))
 
         If Not bBatch Then

@@ -163,6 +163,28 @@ text A1: Secret
         Assert.Contains("textbox T: Box" & vbLf, after)
     End Sub
 
+    ' Declining the confirmation, or a book too large to copy (over 260 sheets), ends the command
+    ' with the engine's translation lock released.
+    <Theory>
+    <InlineData(False, "キャンセル", "翻訳確認")>
+    <InlineData(True, "OK", "ブック翻訳に失敗しました。")>
+    Public Sub Book_StoppedBeforeTranslating_ReleasesTheTranslationLock(newBook As Boolean, answer As String, message As String)
+        Dim sheets = Enumerable.Range(1, 261).Select(Function(i) "sheet: S" & i & vbLf & "text A1: Hello " & i)
+        Dim s As Session = Start(String.Join(vbLf, sheets) & vbLf, 1, newBook:=newBook)
+        Assert.Contains(message, Translate(s, DialogAnswerer.Click(answer)).Single())
+        Assert.Equal(0, EngineState.Take("MutexTrans"))
+        s.Close()
+    End Sub
+
+    ' TransTextBox, which translates a sheet's text boxes line by line, reports their success.
+    <Fact>
+    Public Sub TransTextBox_AllBoxesTranslated_ReturnsTrue()
+        Dim s As Session = Start(Doc, 2)
+        Dim library = GetType(ThisAddIn).Assembly.GetType("ExcelJSVR2007.COMJSV8_Lib")
+        Assert.True(library.GetMethod("TransTextBox").Invoke(Nothing, {s.App.ActiveSheet}))
+        Assert.Contains("textbox Text 1 [Times New Roman]: [01] First\n[01] Second" & vbLf, Text(s))
+    End Sub
+
     <Fact>
     Public Sub Sheet_IntoACopyAfterTheActiveSheet()
         Dim s As Session = Start(Doc, 2, newSheet:=True)
