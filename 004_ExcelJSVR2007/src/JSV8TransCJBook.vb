@@ -181,8 +181,8 @@ Module JSV8TransCJBook
                     l = JESelTransBook(TKDlg)
                     oExcel.ActiveSheet.Range("A1").Select()
 
-                    ' -1 means the dialog was cancelled; l keeps -1, so no completion message is
-                    ' shown.
+                    ' -1 means the dialog was cancelled, a stop was asked or a cell failed; l keeps
+                    ' -1, so no completion message is shown.
                     If l = -1 Then
                         Exit For
                     End If
@@ -237,8 +237,8 @@ JSV8TransCJBook_EXIT:
     End Sub
 
     ''' <summary>
-    ''' Returns -1 only on dialog cancel; a STOP request, a failed translation or an error returns 0
-    ''' without advancing iProgressPast.
+    ''' Returns -1 on dialog cancel, a STOP request, a failed translation or an error, without
+    ''' advancing iProgressPast; 0 once every cell is done.
     ''' </summary>
     Public Function JESelTransBook(ByVal TKDlg As COMJSV8_TransKeikaDlg) As Long
         On Error GoTo L0
@@ -275,7 +275,7 @@ JSV8TransCJBook_EXIT:
             Else
                 bFlag = JL4RegReadString("FileTransGoSetting", strHypertext, HKEY_CURRENT_USER, "Software\Quatevel\jSeoulV8")
                 If strHypertext = "STOP" Then
-                    Exit Function
+                    Return -1
                 End If
                 ' The position is cumulative: with 120 cells done on earlier sheets, the 5th cell
                 ' here posts 125.
@@ -306,7 +306,7 @@ JSV8TransCJBook_EXIT:
                     objRangeKai.Font.Name = L_Select_Font(regDataNew.nCJJC_Sel, 1)
                     My.Computer.Clipboard.Clear()
                 Else
-                    Exit Function
+                    Return -1
                 End If
 
             End If
@@ -318,7 +318,7 @@ JSV8TransCJBook_EXIT:
 
         Exit Function
 L0:
-        Exit Function
+        Return -1
     End Function
 
 End Module

@@ -274,15 +274,17 @@ JESelectHidden_Error2:
                                 My.Computer.Clipboard.Clear()
                             Catch ex As Exception
                                 '翻訳に失敗したセルがあるかもしれない
+                                flgTransOK = False
                             End Try
                         Else
                             '翻訳に失敗したセルがあるかもしれない
+                            flgTransOK = False
                             Exit For
                         End If
 
                     End If
                 Catch ex As Exception
-
+                    flgTransOK = False
                 End Try
             Next
 

@@ -67,8 +67,8 @@ Module JSV8TransCJSheet
         End If
         oExcel.ActiveSheet.Range("A1").Select()
 
-        ' -1 means the progress dialog was cancelled: the shapes and headers are left as they are
-        ' and no completion message is shown.
+        ' -1 means the progress dialog was cancelled or a cell failed: the shapes and headers are
+        ' left as they are and no completion message is shown.
         If l <> -1 Then
             bFlag = TransAutoShape(objWorksheetKai)
             If bFlag Then
