@@ -413,6 +413,7 @@ L0:
         On Error GoTo L0
         Dim dlg As New COMJSV8EnvDialog()
         dlg.ShowDialog()
+        dlg.Dispose()
 L0:
     End Sub
 
@@ -453,6 +454,7 @@ L0:
             regDataNew.nCJJC_Sel = nCJ_JCSel
             TransMethodBtn.Label = L_Select_Str(nCJ_JCSel) + "▼"
         End If
+        dlg.Dispose()
 L0:
     End Sub
 
