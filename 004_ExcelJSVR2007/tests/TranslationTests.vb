@@ -183,6 +183,7 @@ text A1: Secret
         Dim library = GetType(ThisAddIn).Assembly.GetType("ExcelJSVR2007.COMJSV8_Lib")
         Assert.True(library.GetMethod("TransTextBox").Invoke(Nothing, {s.App.ActiveSheet}))
         Assert.Contains("textbox Text 1 [Times New Roman]: [01] First\n[01] Second" & vbLf, Text(s))
+        s.Close()
     End Sub
 
     <Fact>
