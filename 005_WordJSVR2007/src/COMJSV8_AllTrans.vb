@@ -530,10 +530,11 @@ ExitMain:
             Range_Dum = Wks_MyRange
 
             ' Font.Hidden is -1 when the first character is hidden and 9999999 (wdUndefined) when
-            ' its state is mixed. In both cases the whole range is deleted.
-            If Wks_MyRange.Characters(1).Font.Hidden = 9999999 Or Wks_MyRange.Characters(1).Font.Hidden = -1 Then
-                Wks_MyRange.Delete()
-            End If
+            ' its state is mixed. Leading hidden characters are deleted, so the translation written
+            ' over the range does not take their hidden format; the visible text stays.
+            While Wks_MyRange.Characters(1).Font.Hidden = 9999999 Or Wks_MyRange.Characters(1).Font.Hidden = -1
+                Wks_MyRange.Characters(1).Delete()
+            End While
 
             '***** Add Start 2008.09.04 *****
             If (IsTBox = True) Or (IsHorF = True) Then

@@ -179,6 +179,14 @@ Public Class WordTests
     End Sub
 
     <Fact>
+    Public Sub ALLTransBTN_TranslatesTheVisibleTextOfAParagraphThatStartsHidden()
+        Dim s As Session = Start("p {hidden:隠し}本文" & vbLf & "p 次" & vbLf, createBook:="False")
+        DialogAnswerer.ClickAnswering(s, "ALLTransBTN", DialogAnswerer.Click("継続"))
+        Assert.Contains("p {fefont=ＭＳ 明朝;felang=1041:[10] 本文}" & vbLf & "p {fefont=ＭＳ 明朝;felang=1041:[10] 次}", Text(s))
+        s.Close()
+    End Sub
+
+    <Fact>
     Public Sub Translations_RefusedWhenTheEngineCannotStartThePair()
         Dim s As Session = Start("p 本文" & vbLf & "select 0 2" & vbLf, createBook:="False")
         Environment.SetEnvironmentVariable("EXCITE_LANGUAGES", "5")
