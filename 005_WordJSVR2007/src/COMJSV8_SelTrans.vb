@@ -59,7 +59,7 @@ Module COMJSV8_SelTrans
                 If (regDataNew.bDisplayAlert) Then
                     aaMethod.ShowDialog()
                     If gbCanceled Then
-                        GoTo PG_END
+                        GoTo PG_END2
                     End If
                 End If
             End If
@@ -203,11 +203,6 @@ Module COMJSV8_SelTrans
                             bDisplayCompleteFlag = True
 
                         Else
-                            ' Font.Hidden of -1 (True) or 9999999 (wdUndefined) deletes the piece
-                            ' after it was copied, and the result is then inserted at that spot.
-                            If RngX.Characters.Item(1).Font.Hidden = 9999999 Or RngX.Characters.Item(1).Font.Hidden = -1 Then
-                                RngX.Delete()
-                            End If
                             hh = JSWordClipTransClip(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 0, 1)
                             ' Only a positive result brings text back from the clipboard. Zero or
                             ' negative marks the piece italic and stops the run, keeping pieces
@@ -226,6 +221,11 @@ Module COMJSV8_SelTrans
                                         Mid(strSrcWordSel, k, 1) = Chr(&H20)
                                     End If
                                 Next k
+                                ' Font.Hidden of -1 (True) or 9999999 (wdUndefined) deletes the
+                                ' piece once translated, and the result is then inserted at that spot.
+                                If RngX.Characters.Item(1).Font.Hidden = 9999999 Or RngX.Characters.Item(1).Font.Hidden = -1 Then
+                                    RngX.Delete()
+                                End If
                                 RngX.Text = strSrcWordSel
                                 ' Engine names ending in "1" (entries 2 to 6) set the Western
                                 ' language and font; the others set the East Asian ones. Entry 3,
