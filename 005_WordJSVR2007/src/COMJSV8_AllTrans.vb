@@ -66,6 +66,7 @@ Partial Module COMJSV8_AllTrans
         Dim wks_ShowAllSw As Boolean
         Dim wks_ShowFieldCode As Boolean
         Dim wks_REPLACE_SW As Boolean
+        Dim wksViewType As Object
 
         '-------20080131T---------start
         Dim regctlSw As Boolean
@@ -86,6 +87,7 @@ Partial Module COMJSV8_AllTrans
                 If regDataNew.bCreateBook = False And regDataNew.bDisplayAlert Then
                     resID.ShowDialog()
                     If gbCanceled Then
+                        intRet = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
                         GoTo ExitMain
                     End If
                 End If
@@ -94,6 +96,7 @@ Partial Module COMJSV8_AllTrans
             ' Ｗｏｒｄがオープンされていないので処理を中止する。
             If oWord.Documents.Count = 0 Then
                 Beep()
+                intRet = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
                 GoTo ExitMain
             End If
 
@@ -105,14 +108,14 @@ Partial Module COMJSV8_AllTrans
                     p_FullName = oWord.ActiveDocument.FullName
                     ' ファイルのコピーを作成
                     If CreateFileClone() = False Then
+                        intRet = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
                         GoTo ExitMain
                     End If
                     p_Name = oWord.ActiveDocument.Name
                 End If
             End If
 
-            Dim wksViewType As Object
-            ' The original view type is saved here and restored after EndTrans.
+            ' The original view type is saved here and restored after EndTrans, or on an error.
             wksViewType = oWord.ActiveWindow.View.Type
             oWord.ActiveWindow.View.Type = Word.WdViewType.wdPrintView
 
@@ -298,6 +301,7 @@ EndTrans:
 
         Catch ex As Exception
             Try
+                intRet = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
                 TransKeikaDlg.Atoshimatu()
 
                 If wks_ShowFieldCode And oWord.ActiveDocument.ActiveWindow.View.ShowFieldCodes = True Then
@@ -307,10 +311,15 @@ EndTrans:
                 If wks_REPLACE_SW = True Then
                     oWord.Options.ReplaceSelection = False
                 End If
+                If wks_ShowAllSw = True Then
+                    oWord.ActiveDocument.ActiveWindow.View.ShowAll = False
+                End If
                 oWord.ActiveDocument.UndoClear()
+                oWord.ActiveWindow.View.Type = wksViewType
             Catch
             End Try
-            Exit Sub
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "アドイン翻訳")
+            GoTo ExitMain
         End Try
 ExitMain:
 
@@ -860,7 +869,7 @@ ExitMain:
                                 End Select
                             Else
                                 ' 言語チェックスイッチOFF
-                                Call ATFEC_Proc(Wks_MyRange, FESel(z), FENIndex(z), False)
+                                Call ATFEC_Proc(wkRange, FESel(z), FENIndex(z), False)
                                 '********************************************************
                                 Select Case FESel(z)
                                     Case 1
@@ -1127,8 +1136,8 @@ LE_ControlCut_Err:
     Private Sub ATFEC_Proc(ByVal WMyRange As Word.Range, ByVal WFESel As Long, ByVal WFENIndex As Long, _
                          ByVal PP_Sw As Boolean)
         ' Works like ATSelLangFont, but for the note or comment selected by WFESel (1 footnote, 2
-        ' endnote, 3 comment) and WFENIndex. Both branches choose by the last character of
-        ' L_Select(...), and no italics are set here. Errors are ignored.
+        ' endnote, 3 comment) and WFENIndex. As there, PP_Sw False chooses by the first character of
+        ' L_Select(...); no italics are set here. Errors are ignored.
         Dim wksLangID As Long
         Dim wksFontName As String
 
@@ -1167,7 +1176,7 @@ LE_ControlCut_Err:
             wksLangID = L_Select_LangID(regDataNew.nCJJC_Sel, 2)
             wksFontName = L_Select_Font(regDataNew.nCJJC_Sel, 2)
 
-            If Right(L_Select(regDataNew.nCJJC_Sel), 1) <> "1" Then
+            If Left(L_Select(regDataNew.nCJJC_Sel), 1) <> "1" Then
                 Select Case WFESel
                     Case 1
                         WMyRange.Footnotes(WFENIndex).Range.LanguageIDFarEast = wksLangID
@@ -1239,8 +1248,8 @@ Err_Exec:
     ''' Builds name + language suffix + counter + extension and takes the first counter, from 1 to
     ''' 32767, whose file is not found in strPath. Example: "report.docx" with suffix S tries
     ''' "reportS1.docx", then "reportS2.docx", and so on. strExitName returns the extension
-    ''' including the dot. If every candidate exists, the last one is returned; on error the result
-    ''' is "".
+    ''' including the dot, "" when the name has none. If every candidate exists, the last one is
+    ''' returned; on error the result is "".
     ''' </summary>
     Private Function CreateFileNameEx(ByVal strPath As String, ByVal strName As String, ByRef strExitName As String) As String
         Dim i As Long
@@ -1254,6 +1263,7 @@ Err_Exec:
                 Exit For
             End If
         Next
+        If f = 1 Then f = Len(strName) + 1
         strExitName = Right(strName, Len(strName) - f + 1)
         For i = 1 To 32767
             wkTemp = Left(strName, f - 1) + L_Select_LangExt(nCJ_JCSel) + Format(i)
