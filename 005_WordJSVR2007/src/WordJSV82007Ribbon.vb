@@ -621,6 +621,7 @@ Err_Proc:
             regDataNew.nCJJC_Sel = nCJ_JCSel
             TransMethodBtn.Label = L_Select_Str(nCJ_JCSel) & "▼"
         End If
+        dlgTransMethod.Dispose()
 Err_Proc:
 
     End Sub
@@ -663,6 +664,7 @@ Err_Proc:
             ' Errors from the settings dialog are swallowed, and nothing on the ribbon is reloaded
             ' afterward.
             dlgEnvSetting.ShowDialog()
+            dlgEnvSetting.Dispose()
         Catch ex As Exception
 
         End Try
