@@ -129,7 +129,7 @@ internal unsafe partial class Module1
     /// The module's start-up stages, each storing its message before its work: the default app
     /// domain, then the unload events. Once they are registered, OnProcessExit acts.
     /// </summary>
-    internal static void pk(Native2.LanguageSupport * t)
+    internal static void pk(CrtImplementationDetails.LanguageSupport * t)
     {
         ReportAppDomainLoadFailure(t);
         RegisterUnloadEvents(t);
@@ -261,17 +261,17 @@ internal unsafe partial class Module1
 
     internal static void ThrowModuleLoadException(string errorMessage)
     {
-        throw new Native2.ModuleLoadException(errorMessage, null);
+        throw new CrtImplementationDetails.ModuleLoadException(errorMessage, null);
     }
 
     internal static void ThrowModuleLoadException(string errorMessage, Exception innerException)
     {
-        throw new Native2.ModuleLoadException(errorMessage, innerException);
+        throw new CrtImplementationDetails.ModuleLoadException(errorMessage, innerException);
     }
 
     internal static void ThrowNestedModuleLoadException(Exception innerException, Exception nestedException)
     {
-        throw new Native2.ModuleLoadException("The C++ module failed to load, and releasing it failed as well.\n", innerException, nestedException);
+        throw new CrtImplementationDetails.ModuleLoadException("The C++ module failed to load, and releasing it failed as well.\n", innerException, nestedException);
     }
 
     /// <summary>
@@ -329,7 +329,7 @@ internal unsafe partial class Module1
     [STAThread]
     internal static void Main()
     {
-        Native2.LanguageSupport languageSupport;
+        CrtImplementationDetails.LanguageSupport languageSupport;
         InitializeLanguageSupport(&languageSupport);
         StartNativeModule(&languageSupport);
         ReleaseLanguageSupport(&languageSupport);

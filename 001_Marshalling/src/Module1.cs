@@ -17,13 +17,13 @@ internal unsafe partial class Module1
     internal static int exitGuard;
 
     [FixedAddressValueType]
-    internal static Native2.Progress.State unloadProgress;
+    internal static CrtImplementationDetails.Progress.State unloadProgress;
 
     [FixedAddressValueType]
     internal static bool startupComplete;
 
     [FixedAddressValueType]
-    internal static Native2.Progress.State registerProgress;
+    internal static CrtImplementationDetails.Progress.State registerProgress;
 
     /// <summary>
     /// OnProcessExit does nothing while this is 0.
@@ -32,10 +32,10 @@ internal unsafe partial class Module1
     internal static int unloadEventArmed;
 
     [FixedAddressValueType]
-    internal static Native2.Progress.State appDomainProgress;
+    internal static CrtImplementationDetails.Progress.State appDomainProgress;
 
     [FixedAddressValueType]
-    internal static Native2.Progress.State unloadEventsProgress;
+    internal static CrtImplementationDetails.Progress.State unloadEventsProgress;
 
     [FixedAddressValueType]
     internal static uint __exit_list_size_app_domain;
@@ -1091,28 +1091,28 @@ internal unsafe partial class Module1
 
     internal static void ResetAppDomainProgress()
     {
-        appDomainProgress = Native2.Progress.State.Uninitialized;
+        appDomainProgress = CrtImplementationDetails.Progress.State.Uninitialized;
     }
 
     internal static void ResetRegisterProgress()
     {
-        registerProgress = Native2.Progress.State.Uninitialized;
+        registerProgress = CrtImplementationDetails.Progress.State.Uninitialized;
     }
 
     internal static void ResetUnloadEventsProgress()
     {
-        unloadEventsProgress = Native2.Progress.State.Uninitialized;
+        unloadEventsProgress = CrtImplementationDetails.Progress.State.Uninitialized;
     }
 
     internal static void ResetUnloadProgress()
     {
-        unloadProgress = Native2.Progress.State.Uninitialized;
+        unloadProgress = CrtImplementationDetails.Progress.State.Uninitialized;
     }
 
     /// <summary>
     /// The message is stored before ow() runs, so a failure inside ow() is reported with this text.
     /// </summary>
-    internal static void ReportAppDomainLoadFailure(Native2.LanguageSupport * t)
+    internal static void ReportAppDomainLoadFailure(CrtImplementationDetails.LanguageSupport * t)
     {
         SetHandleTarget((HandleHolder *)t, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
         ow();
@@ -1123,7 +1123,7 @@ internal unsafe partial class Module1
     /// reported with this text.
     /// </summary>
     [DebuggerStepThrough]
-    internal static void RegisterUnloadEvents(Native2.LanguageSupport * t)
+    internal static void RegisterUnloadEvents(CrtImplementationDetails.LanguageSupport * t)
     {
         SetHandleTarget((HandleHolder *)t, "The C++ module failed to load during registration for the unload events.\n");
         RegisterModuleUninitializer(new EventHandler(OnProcessExit));
@@ -1185,7 +1185,7 @@ internal unsafe partial class Module1
     /// </summary>
     [DebuggerStepThrough]
     [ReliabilityContract(Consistency.WillNotCorruptState, Cer.Success)]
-    internal static void ReleaseAfterFailure(Native2.LanguageSupport * t, System.Exception innerException)
+    internal static void ReleaseAfterFailure(CrtImplementationDetails.LanguageSupport * t, System.Exception innerException)
     {
         try
         {
@@ -1213,7 +1213,7 @@ internal unsafe partial class Module1
     /// </summary>
     [DebuggerStepThrough]
     [ReliabilityContract(Consistency.WillNotCorruptState, Cer.Success)]
-    internal static void StartNativeModule(Native2.LanguageSupport * t)
+    internal static void StartNativeModule(CrtImplementationDetails.LanguageSupport * t)
     {
         bool incremented = false;
         RuntimeHelpers.PrepareConstrainedRegions();
@@ -1258,13 +1258,13 @@ internal unsafe partial class Module1
     /// <summary>
     /// Allocates the message handle for t and returns t.
     /// </summary>
-    internal static Native2.LanguageSupport * InitializeLanguageSupport(Native2.LanguageSupport * t)
+    internal static CrtImplementationDetails.LanguageSupport * InitializeLanguageSupport(CrtImplementationDetails.LanguageSupport * t)
     {
         AllocateHandle((HandleHolder *)t);
         return t;
     }
 
-    internal static void ReleaseLanguageSupport(Native2.LanguageSupport * t)
+    internal static void ReleaseLanguageSupport(CrtImplementationDetails.LanguageSupport * t)
     {
         FreeHandle((HandleHolder *)t);
     }
@@ -1462,7 +1462,7 @@ internal unsafe partial class Module1
     [DebuggerStepThrough]
     internal static ModuleHandle GetThisModuleHandle()
     {
-        return typeof(Native2.ThisModule).Module.ModuleHandle;
+        return typeof(CrtImplementationDetails.ThisModule).Module.ModuleHandle;
     }
 
     /// <summary>

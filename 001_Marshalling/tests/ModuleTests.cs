@@ -114,7 +114,7 @@ public unsafe class ModuleTests : IDisposable
     [Fact]
     public void StartUpCountsOnceAndAFailedOneGivesTheCountBackAndThrowsItsStage()
     {
-        Native2.LanguageSupport support;
+        CrtImplementationDetails.LanguageSupport support;
         Module1.InitializeLanguageSupport(&support);
         Module1.StartNativeModule(&support);
         Assert.Equal(1, Module1.lm);
@@ -123,8 +123,8 @@ public unsafe class ModuleTests : IDisposable
         Assert.Equal("The C++ module failed to load during registration for the unload events.\n", Module1.GetHandleTarget((HandleHolder*)&support));
 
         Module1.__native_startup_state = __enative_startup_state.__initializing;
-        Native2.LanguageSupport* t = &support;
-        var error = Assert.Throws<Native2.ModuleLoadException>(() => Module1.StartNativeModule(t));
+        CrtImplementationDetails.LanguageSupport* t = &support;
+        var error = Assert.Throws<CrtImplementationDetails.ModuleLoadException>(() => Module1.StartNativeModule(t));
         Assert.Equal("The C++ module failed to load while attempting to initialize the default appdomain.\n", error.Message);
         Assert.IsType<InvalidOperationException>(error.InnerException);
         Assert.Equal(1, Module1.lm);
