@@ -11,23 +11,25 @@ internal unsafe partial class Module1
 {
     /// <summary>
     /// The shared load count: StartNativeModule takes one, each exit through OnProcessExit or a
-    /// failed start gives one back, and the call that reaches 0 runs pn().
+    /// failed start gives one back, and the call that reaches 0 runs
+    /// UninitializeDefaultDomain().
     /// </summary>
-    internal static int lm;
+    internal static int loadCount;
 
     /// <summary>
-    /// lj: the per-process start-up has run; lp: the native start-up has run and the C runtime needs
-    /// shutting down; ll: the native start-up ran from a class constructor. RunExitCleanup clears all three.
+    /// perProcessStarted: the per-process start-up has run; nativeStarted: the native start-up has
+    /// run and the C runtime needs shutting down; nativeStartedFromClassConstructor: the native
+    /// start-up ran from a class constructor. RunExitCleanup clears all three.
     /// </summary>
-    internal static bool lj, lp, ll;
+    internal static bool perProcessStarted, nativeStarted, nativeStartedFromClassConstructor;
 
     /// <summary>
-    /// The process exit list, as _initatexit_m sets it up: encoded start (lu) and end (lv) pointers
-    /// and its size in slots (lt).
+    /// The process exit list, as _initatexit_m sets it up: encoded start (__onexitbegin_m) and end
+    /// (__onexitend_m) pointers and its size in slots (__exit_list_size).
     /// </summary>
-    internal static void* lu, lv;
+    internal static void* __onexitbegin_m, __onexitend_m;
 
-    internal static uint lt;
+    internal static uint __exit_list_size;
 
     internal static __enative_startup_state __native_startup_state;
 
@@ -44,20 +46,20 @@ internal unsafe partial class Module1
     [FixedAddressValueType]
     internal static AFX_MSGMAP endMessMap, waitMap, addinsAppMap, aboutMap, addinsDlgMap;
 
-    internal static AFX_MSGMAP * mg() { fixed (AFX_MSGMAP * map = &endMessMap) return map; }
+    internal static AFX_MSGMAP * GetEndMessThisMessageMap() { fixed (AFX_MSGMAP * map = &endMessMap) return map; }
 
-    internal static AFX_MSGMAP * mt() { fixed (AFX_MSGMAP * map = &waitMap) return map; }
+    internal static AFX_MSGMAP * GetWaitThisMessageMap() { fixed (AFX_MSGMAP * map = &waitMap) return map; }
 
-    internal static AFX_MSGMAP * mw() { fixed (AFX_MSGMAP * map = &addinsAppMap) return map; }
+    internal static AFX_MSGMAP * GetAddinsAppThisMessageMap() { fixed (AFX_MSGMAP * map = &addinsAppMap) return map; }
 
-    internal static AFX_MSGMAP * nj() { fixed (AFX_MSGMAP * map = &aboutMap) return map; }
+    internal static AFX_MSGMAP * GetAboutThisMessageMap() { fixed (AFX_MSGMAP * map = &aboutMap) return map; }
 
-    internal static AFX_MSGMAP * no() { fixed (AFX_MSGMAP * map = &addinsDlgMap) return map; }
+    internal static AFX_MSGMAP * GetAddinsDlgThisMessageMap() { fixed (AFX_MSGMAP * map = &addinsDlgMap) return map; }
 
     /// <summary>
     /// Brings the add-ins dialog's window up to date after a command and before it closes.
     /// </summary>
-    internal static void nz(CDorvaTroDlg * t)
+    internal static void UpdateAddinsDialog(CDorvaTroDlg * t)
     {
         UpdateWindow(*(HWND__ **)((byte *)t + 32));
     }
@@ -129,7 +131,7 @@ internal unsafe partial class Module1
     /// The module's start-up stages, each storing its message before its work: the default app
     /// domain, then the unload events. Once they are registered, OnProcessExit acts.
     /// </summary>
-    internal static void pk(CrtImplementationDetails.LanguageSupport * t)
+    internal static void RunStartupStages(CrtImplementationDetails.LanguageSupport * t)
     {
         ReportAppDomainLoadFailure(t);
         RegisterUnloadEvents(t);
@@ -140,7 +142,7 @@ internal unsafe partial class Module1
     /// Starts the default app domain's native and per-process parts; the native part once per
     /// process. A native start-up found still under way is a load failure. RunExitCleanup undoes this.
     /// </summary>
-    internal static void ow()
+    internal static void StartNativeAndPerProcess()
     {
         if (__native_startup_state == __enative_startup_state.__initializing)
         {
@@ -149,33 +151,33 @@ internal unsafe partial class Module1
         if (__native_startup_state == __enative_startup_state.__uninitialized)
         {
             __native_startup_state = __enative_startup_state.__initialized;
-            lp = true;
+            nativeStarted = true;
         }
-        lj = true;
+        perProcessStarted = true;
     }
 
     /// <summary>
     /// Whether the module has per-process exit work: its exit list is set up.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool ot()
+    internal static bool HasProcessExitList()
     {
-        return lu != null;
+        return __onexitbegin_m != null;
     }
 
     /// <summary>
     /// Whether the module's native part has started.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool ou()
+    internal static bool IsNativeStarted()
     {
-        return lp;
+        return nativeStarted;
     }
 
     /// <summary>
     /// Run by the last exit: undoes the default domain's start-up.
     /// </summary>
-    internal static void pn()
+    internal static void UninitializeDefaultDomain()
     {
         RunExitCleanup(null);
     }
@@ -187,7 +189,7 @@ internal unsafe partial class Module1
 
     internal static void _exit_callback()
     {
-        RunExitList(ref lu, ref lv);
+        RunExitList(ref __onexitbegin_m, ref __onexitend_m);
     }
 
     /// <summary>
@@ -224,12 +226,12 @@ internal unsafe partial class Module1
     /// <summary>
     /// The lock object, kept in the GCHandle that gcHandleCookie holds; null while there is none.
     /// </summary>
-    internal static object qa()
+    internal static object GetLockObject()
     {
         return GetModuleHandleValue() is GCHandle handle ? handle.Target : null;
     }
 
-    internal static void pz(object lockObject)
+    internal static void SetLockObject(object lockObject)
     {
         gcHandleCookie = GCHandle.ToIntPtr(GCHandle.Alloc(lockObject)).ToPointer();
     }
@@ -237,7 +239,7 @@ internal unsafe partial class Module1
     /// <summary>
     /// Frees the lock object's handle.
     /// </summary>
-    internal static void qb()
+    internal static void FreeLockObject()
     {
         if (GetModuleHandleValue() is GCHandle handle)
         {
@@ -249,12 +251,12 @@ internal unsafe partial class Module1
     /// <summary>
     /// NativeSlot's copy (a copy-constructed CString) and release (its destructor).
     /// </summary>
-    internal static void qs(NativeSlot * target, NativeSlot * source)
+    internal static void CopyString(NativeSlot * target, NativeSlot * source)
     {
         ConstructString(target, source);
     }
 
-    internal static void qx(NativeSlot * target)
+    internal static void ReleaseString(NativeSlot * target)
     {
         DestroyString(target);
     }

@@ -676,7 +676,7 @@ internal unsafe partial class Module1
 
     internal static AFX_MSGMAP * GetEndMessMessageMap(CDlgEndMess * t)
     {
-        return mg();
+        return GetEndMessThisMessageMap();
     }
 
     /// <summary>
@@ -753,7 +753,7 @@ internal unsafe partial class Module1
 
     internal static AFX_MSGMAP * GetWaitMessageMap(CDlgWait * t)
     {
-        return mt();
+        return GetWaitThisMessageMap();
     }
 
     /// <summary>
@@ -781,7 +781,7 @@ internal unsafe partial class Module1
 
     internal static AFX_MSGMAP * GetAddinsAppMessageMap(CDorvaTroApp * t)
     {
-        return mw();
+        return GetAddinsAppThisMessageMap();
     }
 
     internal static void InitializeAddinsApp(CDorvaTroApp * t)
@@ -800,7 +800,7 @@ internal unsafe partial class Module1
 
     internal static AFX_MSGMAP * GetAboutMessageMap(CAboutDlg * t)
     {
-        return nj();
+        return GetAboutThisMessageMap();
     }
 
     internal static void ExchangeAddinsDlgData(CDorvaTroDlg * t, CDataExchange * pDX)
@@ -809,7 +809,7 @@ internal unsafe partial class Module1
 
     internal static AFX_MSGMAP * GetAddinsDlgMessageMap(CDorvaTroDlg * t)
     {
-        return no();
+        return GetAddinsDlgThisMessageMap();
     }
 
     /// <summary>
@@ -859,7 +859,7 @@ internal unsafe partial class Module1
 
     internal static void ResetAddinsDialog(CDorvaTroDlg * t)
     {
-        nz(t);
+        UpdateAddinsDialog(t);
         BaseCloseDialog((CDialog *)t);
     }
 
@@ -971,7 +971,7 @@ internal unsafe partial class Module1
         // Base routing runs after the groups are brought in step, so any handler it reaches sees
         // the synced states.
         int retVal = BaseOnCommand((CWnd *)t, wParam, lParam);
-        nz(t);
+        UpdateAddinsDialog(t);
         return retVal;
     }
 
@@ -1051,21 +1051,22 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// True when ot() holds and lj is false. Otherwise all three must hold: ou() is true, ll is
+    /// True when HasProcessExitList() holds and perProcessStarted is false. Otherwise all three
+    /// must hold: IsNativeStarted() is true, nativeStartedFromClassConstructor is
     /// false, and the native startup state is uninitialized.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
     internal static bool ShouldRunExitCleanup()
     {
         bool result;
-        if (ot() && !(lj))
+        if (HasProcessExitList() && !(perProcessStarted))
         {
             result = true;
         }
         else
         {
-            // Reached only when ot() is false or lj is set.
-            result = ou() && !(ll) && (__native_startup_state == __enative_startup_state.__uninitialized);
+            // Reached only when HasProcessExitList() is false or perProcessStarted is set.
+            result = IsNativeStarted() && !(nativeStartedFromClassConstructor) && (__native_startup_state == __enative_startup_state.__uninitialized);
         }
         return result;
     }
@@ -1110,12 +1111,13 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// The message is stored before ow() runs, so a failure inside ow() is reported with this text.
+    /// The message is stored before StartNativeAndPerProcess() runs, so a failure inside
+    /// StartNativeAndPerProcess() is reported with this text.
     /// </summary>
     internal static void ReportAppDomainLoadFailure(CrtImplementationDetails.LanguageSupport * t)
     {
         SetHandleTarget((HandleHolder *)t, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
-        ow();
+        StartNativeAndPerProcess();
     }
 
     /// <summary>
@@ -1135,22 +1137,23 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// Runs the exit callback, then clears lj. The CRT is shut down only when lp is set. ll is
+    /// Runs the exit callback, then clears perProcessStarted. The CRT is shut down only when
+    /// nativeStarted is set. nativeStartedFromClassConstructor is
     /// cleared last. The cookie is not read, and the result is always 0.
     /// </summary>
     internal static int RunExitCleanup(void * cookie)
     {
         _exit_callback();
-        lj = false;
-        if (lp)
+        perProcessStarted = false;
+        if (nativeStarted)
         {
             _cexit();
             // Putting the startup state back to uninitialized is the condition that the second
             // branch of ShouldRunExitCleanup tests for.
             __native_startup_state = __enative_startup_state.__uninitialized;
-            lp = false;
+            nativeStarted = false;
         }
-        ll = false;
+        nativeStartedFromClassConstructor = false;
         return 0;
     }
 
@@ -1166,14 +1169,16 @@ internal unsafe partial class Module1
         if (unloadEventArmed != 0 && Interlocked.Exchange(ref exitGuard, 1) == 0)
         {
             // Each exit that gets past the gate takes one off the shared load count, and only the
-            // call that brings it to zero runs pn(). With a count of 2, the first exit leaves 1
-            // and skips pn(); the second reaches 0 and runs it.
-            bool isLoadedDomain = Interlocked.Decrement(ref lm) == 0;
-            // The app exit callback runs for every exit that passes the gate, always before pn().
+            // call that brings it to zero runs UninitializeDefaultDomain(). With a count of 2, the
+            // first exit leaves 1 and skips UninitializeDefaultDomain(); the second reaches 0 and
+            // runs it.
+            bool isLoadedDomain = Interlocked.Decrement(ref loadCount) == 0;
+            // The app exit callback runs for every exit that passes the gate, always before
+            // UninitializeDefaultDomain().
             _app_exit_callback();
             if (isLoadedDomain)
             {
-                pn();
+                UninitializeDefaultDomain();
             }
         }
     }
@@ -1189,11 +1194,11 @@ internal unsafe partial class Module1
     {
         try
         {
-            bool lastDomain = Interlocked.Decrement(ref lm) == 0;
+            bool lastDomain = Interlocked.Decrement(ref loadCount) == 0;
             RunAppExitCallback();
             if (lastDomain)
             {
-                pn();
+                UninitializeDefaultDomain();
             }
         }
         catch (System.Exception exception)
@@ -1207,7 +1212,7 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// Starts the native module and keeps a shared count of loads in lm. A stage message is stored
+    /// Starts the native module and keeps a shared load count in loadCount. A stage message is stored
     /// in the handle before the work, so the catch blocks can report which stage failed. If storing
     /// the message throws, no count has been taken yet and nothing is released.
     /// </summary>
@@ -1230,15 +1235,15 @@ internal unsafe partial class Module1
                 // so a thread abort cannot land between the increment and the flag being set
                 // below. The flag then tells the catch blocks whether there is a count to give
                 // back.
-                Interlocked.Increment(ref lm);
+                Interlocked.Increment(ref loadCount);
                 incremented = true;
             }
-            pk(t);
+            RunStartupStages(t);
         }
         catch (System.Exception exception)
         {
             // The count is given back before the load error is raised, so a failed start never
-            // leaves lm one too high.
+            // leaves loadCount one too high.
             if (incremented)
             {
                 ReleaseAfterFailure(t, exception);
@@ -1337,7 +1342,7 @@ internal unsafe partial class Module1
     internal static bool HasHandle()
     {
         bool result;
-        if (qa() == null)
+        if (GetLockObject() == null)
         {
             result = false;
         }
@@ -1349,9 +1354,9 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// The first call, made while qa() is null, clears the cookie, passes a new lock object to pz
-    /// and resets the depth to 0. Every call then adds one to the depth. Example: two calls leave
-    /// the depth at 2.
+    /// The first call, made while GetLockObject() is null, clears the cookie, passes a new lock
+    /// object to SetLockObject and resets the depth to 0. Every call then adds one to the depth.
+    /// Example: two calls leave the depth at 2.
     /// </summary>
     [DebuggerStepThrough]
     internal static void EnsureHandle()
@@ -1360,7 +1365,7 @@ internal unsafe partial class Module1
         {
             object lockObject = new object();
             gcHandleCookie = null;
-            pz(lockObject);
+            SetLockObject(lockObject);
             lockDepth = 0;
         }
         ++lockDepth;
@@ -1377,15 +1382,15 @@ internal unsafe partial class Module1
         bool retVal = false;
         if (HasHandle())
         {
-            Monitor.Enter(qa());
+            Monitor.Enter(GetLockObject());
             retVal = true;
         }
         return retVal;
     }
 
     /// <summary>
-    /// Releases the monitor on qa() when it exists. The calling thread must already hold that
-    /// monitor.
+    /// Releases the monitor on GetLockObject() when it exists. The calling thread must already
+    /// hold that monitor.
     /// </summary>
     [DebuggerStepThrough]
     [return: MarshalAs(UnmanagedType.U1)]
@@ -1394,7 +1399,7 @@ internal unsafe partial class Module1
         bool retVal = false;
         if (HasHandle())
         {
-            Monitor.Exit(qa());
+            Monitor.Exit(GetLockObject());
             retVal = true;
         }
         return retVal;
@@ -1409,7 +1414,7 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// Pairs with EnsureHandle. qb() runs only when the depth drops to exactly 0; after two
+    /// Pairs with EnsureHandle. FreeLockObject() runs only when the depth drops to exactly 0; after two
     /// EnsureHandle calls, only the second decrement reaches it.
     /// </summary>
     [DebuggerStepThrough]
@@ -1418,12 +1423,13 @@ internal unsafe partial class Module1
         --lockDepth;
         if (lockDepth == 0)
         {
-            qb();
+            FreeLockObject();
         }
     }
 
     /// <summary>
-    /// Sets up an empty exit list of 128 bytes, which is 32 slots of 4 bytes each, so lt holds 32.
+    /// Sets up an empty exit list of 128 bytes, which is 32 slots of 4 bytes each, so
+    /// __exit_list_size holds 32.
     /// The start pointer is stored encoded. The end pointer equals the start, which marks the list
     /// as empty. Returns 0, leaving everything untouched, if no lock handle can be set up.
     /// </summary>
@@ -1434,9 +1440,9 @@ internal unsafe partial class Module1
         if (EnsureAndCheckHandle())
         {
             IntPtr block = Marshal.AllocHGlobal(128);
-            lu = (delegate*<void>*)_encode_pointer(block.ToPointer());
-            lv = lu;
-            lt = 32u;
+            __onexitbegin_m = (delegate*<void>*)_encode_pointer(block.ToPointer());
+            __onexitend_m = __onexitbegin_m;
+            __exit_list_size = 32u;
             retVal = 1;
         }
         return retVal;

@@ -15,15 +15,15 @@ public unsafe class ModuleTests : IDisposable
 
     static void Reset()
     {
-        while (Module1.HasHandle()) Module1.qb();
+        while (Module1.HasHandle()) Module1.FreeLockObject();
         Module1.lockDepth = 0;
-        Module1.lm = 0;
+        Module1.loadCount = 0;
         Module1.ResetExitCounter();
         Module1.ResetExitFlag();
-        Module1.lu = Module1.lv = null;
+        Module1.__onexitbegin_m = Module1.__onexitend_m = null;
         Module1.__onexitbegin_app_domain = Module1.__onexitend_app_domain = null;
         Module1.__native_startup_state = __enative_startup_state.__uninitialized;
-        Module1.lj = Module1.lp = Module1.ll = false;
+        Module1.perProcessStarted = Module1.nativeStarted = Module1.nativeStartedFromClassConstructor = false;
     }
 
     static bool Checked(CDorvaTroDlg* dlg, int id) => Module1.GetButtonCheck((CWnd*)dlg, id) != 0;
@@ -117,7 +117,7 @@ public unsafe class ModuleTests : IDisposable
         CrtImplementationDetails.LanguageSupport support;
         Module1.InitializeLanguageSupport(&support);
         Module1.StartNativeModule(&support);
-        Assert.Equal(1, Module1.lm);
+        Assert.Equal(1, Module1.loadCount);
         Assert.Equal(1, Module1.unloadEventArmed);
         Assert.Equal(__enative_startup_state.__initialized, Module1.__native_startup_state);
         Assert.Equal("The C++ module failed to load during registration for the unload events.\n", Module1.GetHandleTarget((HandleHolder*)&support));
@@ -127,28 +127,28 @@ public unsafe class ModuleTests : IDisposable
         var error = Assert.Throws<CrtImplementationDetails.ModuleLoadException>(() => Module1.StartNativeModule(t));
         Assert.Equal("The C++ module failed to load while attempting to initialize the default appdomain.\n", error.Message);
         Assert.IsType<InvalidOperationException>(error.InnerException);
-        Assert.Equal(1, Module1.lm);
+        Assert.Equal(1, Module1.loadCount);
         Module1.ReleaseLanguageSupport(&support);
     }
 
     [Fact]
     public void ExitGateLetsOneCallerThroughAndTheLastExitCleansUp()
     {
-        Module1.lm = 2;
-        Module1.lj = Module1.lp = true;
+        Module1.loadCount = 2;
+        Module1.perProcessStarted = Module1.nativeStarted = true;
         Module1.OnProcessExit(null, EventArgs.Empty);
-        Assert.Equal(2, Module1.lm);
+        Assert.Equal(2, Module1.loadCount);
 
         Module1.unloadEventArmed = 1;
         Module1.OnProcessExit(null, EventArgs.Empty);
         Module1.OnProcessExit(null, EventArgs.Empty);
-        Assert.Equal(1, Module1.lm);
-        Assert.True(Module1.lj);
+        Assert.Equal(1, Module1.loadCount);
+        Assert.True(Module1.perProcessStarted);
 
         Module1.ResetExitFlag();
         Module1.OnProcessExit(null, EventArgs.Empty);
-        Assert.Equal(0, Module1.lm);
-        Assert.False(Module1.lj || Module1.lp);
+        Assert.Equal(0, Module1.loadCount);
+        Assert.False(Module1.perProcessStarted || Module1.nativeStarted);
     }
 
     [Fact]
@@ -171,9 +171,9 @@ public unsafe class ModuleTests : IDisposable
     {
         Assert.False(Module1.TryEnterLock());
         Module1.EnsureHandle();
-        object lockObject = Module1.qa();
+        object lockObject = Module1.GetLockObject();
         Module1.EnsureHandle();
-        Assert.Same(lockObject, Module1.qa());
+        Assert.Same(lockObject, Module1.GetLockObject());
         Assert.Equal(2, Module1.lockDepth);
         Assert.True(Module1.TryEnterLock());
         Assert.True(Module1.TryExitLock());
@@ -200,28 +200,28 @@ public unsafe class ModuleTests : IDisposable
     {
         Assert.Equal(1, Module1._initatexit_m());
         Assert.Equal(1, Module1._initatexit_app_domain());
-        Assert.Equal(32u, Module1.lt);
+        Assert.Equal(32u, Module1.__exit_list_size);
         Assert.Equal(32u, Module1.__exit_list_size_app_domain);
-        Assert.True(Module1.lu == Module1.lv && Module1._decode_pointer(Module1.lu) != null);
+        Assert.True(Module1.__onexitbegin_m == Module1.__onexitend_m && Module1._decode_pointer(Module1.__onexitbegin_m) != null);
         Assert.True(Module1.__onexitbegin_app_domain == Module1.__onexitend_app_domain);
 
         calls = "";
         Add(ref Module1.__onexitend_app_domain, &First);
         Add(ref Module1.__onexitend_app_domain, &Second);
-        Add(ref Module1.lv, &First);
+        Add(ref Module1.__onexitend_m, &First);
         Module1._app_exit_callback();
         Assert.Equal("21", calls);
         Assert.True(Module1.HasHandle());
         Module1._exit_callback();
         Assert.Equal("211", calls);
-        Assert.True(Module1.lu == null && Module1.__onexitbegin_app_domain == null);
+        Assert.True(Module1.__onexitbegin_m == null && Module1.__onexitbegin_app_domain == null);
         Assert.False(Module1.HasHandle());
     }
 
     [Fact]
     public void ResolveFunctionPointerGivesTheMethodsEntryPoint()
     {
-        var method = typeof(Module1).GetMethod("pn", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic);
+        var method = typeof(Module1).GetMethod("UninitializeDefaultDomain", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic);
         var entry = Module1.ResolveFunctionPointer((delegate*<void*>)method.MetadataToken);
         Assert.Equal(method.MethodHandle.GetFunctionPointer(), (IntPtr)entry);
     }

@@ -17,13 +17,13 @@ namespace Native.Marshalling
 		[SpecialName]
 		public unsafe static void CopyFrom(NativeSlot* target, NativeSlot* source)
 		{
-			Module1.qs(target, source);
+			Module1.CopyString(target, source);
 		}
 
 		[SpecialName]
 		public unsafe static void Release(NativeSlot* target)
 		{
-			Module1.qx(target);
+			Module1.ReleaseString(target);
 		}
 	}
 }
