@@ -249,14 +249,14 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// NativeSlot's copy (a copy-constructed CString) and release (its destructor).
+    /// CString's copy (its copy constructor) and release (its destructor).
     /// </summary>
-    internal static void CopyString(NativeSlot * target, NativeSlot * source)
+    internal static void CopyString(CString * target, CString * source)
     {
         ConstructString(target, source);
     }
 
-    internal static void ReleaseString(NativeSlot * target)
+    internal static void ReleaseString(CString * target)
     {
         DestroyString(target);
     }

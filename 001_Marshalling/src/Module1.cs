@@ -60,32 +60,32 @@ internal unsafe partial class Module1
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int ReplaceInString(NativeSlot * p0, sbyte * p1, sbyte * p2);
+    public static extern int ReplaceInString(CString * p0, sbyte * p1, sbyte * p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int FindInString(NativeSlot * p0, sbyte * p1, int p2);
+    public static extern int FindInString(CString * p0, sbyte * p1, int p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * MidString(NativeSlot * p0, NativeSlot * p1, int p2);
+    public static extern CString * MidString(CString * p0, CString * p1, int p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * MidString(NativeSlot * p0, NativeSlot * p1, int p2, int p3);
+    public static extern CString * MidString(CString * p0, CString * p1, int p2, int p3);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * RightString(NativeSlot * p0, NativeSlot * p1, int p2);
+    public static extern CString * RightString(CString * p0, CString * p1, int p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int CompareString(NativeSlot * p0, sbyte * p1);
+    public static extern int CompareString(CString * p0, sbyte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.StdCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -140,7 +140,7 @@ internal unsafe partial class Module1
     [DllImport("Windows", EntryPoint="CopyConstructString", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * ConstructString(NativeSlot * p0, NativeSlot * p1);
+    public static extern CString * ConstructString(CString * p0, CString * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.StdCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -155,7 +155,7 @@ internal unsafe partial class Module1
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern sbyte * GetStringPointer(AtlStringBuffer * p0);
+    public static extern sbyte * GetStringPointer(CSimpleStringT * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.StdCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -165,37 +165,37 @@ internal unsafe partial class Module1
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * AssignString(NativeSlot * p0, NativeSlot * p1);
+    public static extern CString * AssignString(CString * p0, CString * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int GetStringLength(AtlStringBuffer * p0);
+    public static extern int GetStringLength(CSimpleStringT * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern sbyte * GetStringBuffer(AtlStringBuffer * p0, int p1);
+    public static extern sbyte * GetStringBuffer(CSimpleStringT * p0, int p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * AssignString(NativeSlot * p0, sbyte * p1);
+    public static extern CString * AssignString(CString * p0, sbyte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * ConstructString(NativeSlot * p0, sbyte * p1);
+    public static extern CString * ConstructString(CString * p0, sbyte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern void DestroyString(NativeSlot * p0);
+    public static extern void DestroyString(CString * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * ConstructString(NativeSlot * p0);
+    public static extern CString * ConstructString(CString * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.StdCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -315,57 +315,57 @@ internal unsafe partial class Module1
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * AssignString(NativeSlot * p0, byte * p1);
+    public static extern CString * AssignString(CString * p0, byte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * AppendString(NativeSlot * p0, AtlStringBuffer * p1);
+    public static extern CString * AppendString(CString * p0, CSimpleStringT * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * AppendString(NativeSlot * p0, sbyte * p1);
+    public static extern CString * AppendString(CString * p0, sbyte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int CompareStringNoCase(NativeSlot * p0, sbyte * p1);
+    public static extern int CompareStringNoCase(CString * p0, sbyte * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int DeleteChars(NativeSlot * p0, int p1, int p2);
+    public static extern int DeleteChars(CString * p0, int p1, int p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int FindInString(NativeSlot * p0, sbyte p1, int p2);
+    public static extern int FindInString(CString * p0, sbyte p1, int p2);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern int ReverseFindChar(NativeSlot * p0, sbyte p1);
+    public static extern int ReverseFindChar(CString * p0, sbyte p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern sbyte GetCharAt(AtlStringBuffer * p0, int p1);
+    public static extern sbyte GetCharAt(CSimpleStringT * p0, int p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.Cdecl)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern void ConcatenateStrings(AtlStringBuffer * p0, sbyte * p1, int p2, sbyte * p3, int p4);
+    public static extern void ConcatenateStrings(CSimpleStringT * p0, sbyte * p1, int p2, sbyte * p3, int p4);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern NativeSlot * ConstructString(NativeSlot * p0, IAtlStringMgr * p1);
+    public static extern CString * ConstructString(CString * p0, IAtlStringMgr * p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern IAtlStringMgr * GetStringManager(NativeSlot * p0);
+    public static extern IAtlStringMgr * GetStringManager(CString * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -565,12 +565,12 @@ internal unsafe partial class Module1
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern void ReleaseStringBuffer(AtlStringBuffer * p0);
+    public static extern void ReleaseStringBuffer(CSimpleStringT * p0);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.ThisCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    public static extern void ReleaseStringBuffer(AtlStringBuffer * p0, int p1);
+    public static extern void ReleaseStringBuffer(CSimpleStringT * p0, int p1);
 
     [DllImport("Windows", SetLastError=true, CallingConvention=CallingConvention.StdCall)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
@@ -992,9 +992,9 @@ internal unsafe partial class Module1
     /// returns false without reading index 0, because &amp;&amp; stops at the length test.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool IsSingleCharMatch(NativeSlot * str1, sbyte ch2)
+    internal static bool IsSingleCharMatch(CString * str1, sbyte ch2)
     {
-        return GetStringLength((AtlStringBuffer *)str1) == 1 && GetCharAt((AtlStringBuffer *)str1, 0) == ch2;
+        return GetStringLength((CSimpleStringT *)str1) == 1 && GetCharAt((CSimpleStringT *)str1, 0) == ch2;
     }
 
     internal static int CopyFile(sbyte * lpExistingFileName, sbyte * lpNewFileName, int bFailIfExists)

@@ -12,16 +12,16 @@ namespace Native.Marshalling
 	[MiscellaneousBits(64)]
 	[NativeCppClass]
 	[DebugInfoInPDB]
-	internal struct NativeSlot
+	internal struct CString
 	{
 		[SpecialName]
-		public unsafe static void CopyFrom(NativeSlot* target, NativeSlot* source)
+		public unsafe static void CopyFrom(CString* target, CString* source)
 		{
 			Module1.CopyString(target, source);
 		}
 
 		[SpecialName]
-		public unsafe static void Release(NativeSlot* target)
+		public unsafe static void Release(CString* target)
 		{
 			Module1.ReleaseString(target);
 		}
