@@ -133,7 +133,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static void RunStartupStages(CrtImplementationDetails.LanguageSupport * t)
     {
-        ReportAppDomainLoadFailure(t);
+        InitializeDefaultAppDomain(t);
         RegisterUnloadEvents(t);
         unloadEventArmed = 1;
     }
@@ -228,7 +228,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static object GetLockObject()
     {
-        return GetModuleHandleValue() is GCHandle handle ? handle.Target : null;
+        return GetLockHandle() is GCHandle handle ? handle.Target : null;
     }
 
     internal static void SetLockObject(object lockObject)
@@ -241,7 +241,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static void FreeLockObject()
     {
-        if (GetModuleHandleValue() is GCHandle handle)
+        if (GetLockHandle() is GCHandle handle)
         {
             handle.Free();
             gcHandleCookie = null;
@@ -364,7 +364,7 @@ internal unsafe partial class Module1
                 Console.WriteLine();
             }
         }
-        ResetAddinsDialog(&dlg);
+        CloseAddinsDialog(&dlg);
         if (id == 1)
         {
             CDlgWait wait;

@@ -784,7 +784,7 @@ internal unsafe partial class Module1
         return GetAddinsAppThisMessageMap();
     }
 
-    internal static void InitializeAddinsApp(CDorvaTroApp * t)
+    internal static void DestroyAddinsApp(CDorvaTroApp * t)
     {
         DestroyWinApp((CWinApp *)t);
     }
@@ -857,7 +857,7 @@ internal unsafe partial class Module1
         return *(HICON__ **)((byte *)t + 356);
     }
 
-    internal static void ResetAddinsDialog(CDorvaTroDlg * t)
+    internal static void CloseAddinsDialog(CDorvaTroDlg * t)
     {
         UpdateAddinsDialog(t);
         BaseCloseDialog((CDialog *)t);
@@ -1028,7 +1028,7 @@ internal unsafe partial class Module1
     /// reason of uint.MaxValue.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool IsRuntimeShuttingDown()
+    internal static bool IsSafeForManagedCode()
     {
         if (__native_dllmain_reason == uint.MaxValue)
         {
@@ -1114,7 +1114,7 @@ internal unsafe partial class Module1
     /// The message is stored before StartNativeAndPerProcess() runs, so a failure inside
     /// StartNativeAndPerProcess() is reported with this text.
     /// </summary>
-    internal static void ReportAppDomainLoadFailure(CrtImplementationDetails.LanguageSupport * t)
+    internal static void InitializeDefaultAppDomain(CrtImplementationDetails.LanguageSupport * t)
     {
         SetHandleTarget((HandleHolder *)t, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
         StartNativeAndPerProcess();
@@ -1172,11 +1172,11 @@ internal unsafe partial class Module1
             // call that brings it to zero runs UninitializeDefaultDomain(). With a count of 2, the
             // first exit leaves 1 and skips UninitializeDefaultDomain(); the second reaches 0 and
             // runs it.
-            bool isLoadedDomain = Interlocked.Decrement(ref loadCount) == 0;
+            bool lastDomain = Interlocked.Decrement(ref loadCount) == 0;
             // The app exit callback runs for every exit that passes the gate, always before
             // UninitializeDefaultDomain().
             _app_exit_callback();
-            if (isLoadedDomain)
+            if (lastDomain)
             {
                 UninitializeDefaultDomain();
             }
@@ -1327,7 +1327,7 @@ internal unsafe partial class Module1
     /// null.
     /// </summary>
     [DebuggerStepThrough]
-    internal static System.ValueType GetModuleHandleValue()
+    internal static System.ValueType GetLockHandle()
     {
         if (gcHandleCookie != null)
         {

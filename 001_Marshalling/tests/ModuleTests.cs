@@ -50,7 +50,7 @@ public unsafe class ModuleTests : IDisposable
         Module1.HandleDialogCommand(dlg, (1u << 16) | 1019u, 0);
         Assert.All(Module1.CheckGroups[2], id => Assert.True(Checked(dlg, id)));
 
-        Module1.ResetAddinsDialog(dlg);
+        Module1.CloseAddinsDialog(dlg);
         Assert.Equal(1, Module1.DestroyAddinsDialog(dlg));
         Assert.True(*(IntPtr*)((byte*)dlg + 32) == IntPtr.Zero);
     }
