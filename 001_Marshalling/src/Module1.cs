@@ -1116,7 +1116,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static void InitializeDefaultAppDomain(CrtImplementationDetails.LanguageSupport * t)
     {
-        SetHandleTarget((HandleHolder *)t, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
+        SetHandleTarget((gcroot *)t, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
         StartNativeAndPerProcess();
     }
 
@@ -1127,7 +1127,7 @@ internal unsafe partial class Module1
     [DebuggerStepThrough]
     internal static void RegisterUnloadEvents(CrtImplementationDetails.LanguageSupport * t)
     {
-        SetHandleTarget((HandleHolder *)t, "The C++ module failed to load during registration for the unload events.\n");
+        SetHandleTarget((gcroot *)t, "The C++ module failed to load during registration for the unload events.\n");
         RegisterModuleUninitializer(new EventHandler(OnProcessExit));
     }
 
@@ -1224,7 +1224,7 @@ internal unsafe partial class Module1
         RuntimeHelpers.PrepareConstrainedRegions();
         try
         {
-            SetHandleTarget((HandleHolder *)t, "The C++ module failed to load.\n");
+            SetHandleTarget((gcroot *)t, "The C++ module failed to load.\n");
             RuntimeHelpers.PrepareConstrainedRegions();
             try
             {
@@ -1248,7 +1248,7 @@ internal unsafe partial class Module1
             {
                 ReleaseAfterFailure(t, exception);
             }
-            ThrowModuleLoadException(GetHandleTarget((HandleHolder *)t), exception);
+            ThrowModuleLoadException(GetHandleTarget((gcroot *)t), exception);
         }
         catch
         {
@@ -1256,7 +1256,7 @@ internal unsafe partial class Module1
             {
                 ReleaseAfterFailure(t, (System.Exception)null);
             }
-            ThrowModuleLoadException(GetHandleTarget((HandleHolder *)t), (System.Exception)null);
+            ThrowModuleLoadException(GetHandleTarget((gcroot *)t), (System.Exception)null);
         }
     }
 
@@ -1265,13 +1265,13 @@ internal unsafe partial class Module1
     /// </summary>
     internal static CrtImplementationDetails.LanguageSupport * InitializeLanguageSupport(CrtImplementationDetails.LanguageSupport * t)
     {
-        AllocateHandle((HandleHolder *)t);
+        AllocateHandle((gcroot *)t);
         return t;
     }
 
     internal static void ReleaseLanguageSupport(CrtImplementationDetails.LanguageSupport * t)
     {
-        FreeHandle((HandleHolder *)t);
+        FreeHandle((gcroot *)t);
     }
 
     /// <summary>
@@ -1279,7 +1279,7 @@ internal unsafe partial class Module1
     /// bytes of t. ToInt32 throws OverflowException if the handle value does not fit in 32 bits.
     /// </summary>
     [DebuggerStepThrough]
-    internal static HandleHolder * AllocateHandle(HandleHolder * t)
+    internal static gcroot * AllocateHandle(gcroot * t)
     {
         IntPtr handle = (IntPtr)GCHandle.Alloc(null);
         *(int *)t = handle.ToInt32();
@@ -1291,7 +1291,7 @@ internal unsafe partial class Module1
     /// to a GCHandle throws, so later uses fail instead of reaching a freed handle.
     /// </summary>
     [DebuggerStepThrough]
-    internal static void FreeHandle(HandleHolder * t)
+    internal static void FreeHandle(gcroot * t)
     {
         nint handle = new System.IntPtr(*(int *)t);
         GCHandle gch = (GCHandle)handle;
@@ -1304,7 +1304,7 @@ internal unsafe partial class Module1
     /// GetHandleTarget returns null until this has run.
     /// </summary>
     [DebuggerStepThrough]
-    internal static HandleHolder * SetHandleTarget(HandleHolder * t, string message)
+    internal static gcroot * SetHandleTarget(gcroot * t, string message)
     {
         nint handle = new System.IntPtr(*(int *)t);
         GCHandle gch = (GCHandle)handle;
@@ -1315,7 +1315,7 @@ internal unsafe partial class Module1
     /// <summary>
     /// The cast expects a string, which is all SetHandleTarget stores.
     /// </summary>
-    internal static string GetHandleTarget(HandleHolder * t)
+    internal static string GetHandleTarget(gcroot * t)
     {
         nint handle = new System.IntPtr(*(int *)t);
         GCHandle gch = (GCHandle)handle;

@@ -120,7 +120,7 @@ public unsafe class ModuleTests : IDisposable
         Assert.Equal(1, Module1.loadCount);
         Assert.Equal(1, Module1.unloadEventArmed);
         Assert.Equal(__enative_startup_state.__initialized, Module1.__native_startup_state);
-        Assert.Equal("The C++ module failed to load during registration for the unload events.\n", Module1.GetHandleTarget((HandleHolder*)&support));
+        Assert.Equal("The C++ module failed to load during registration for the unload events.\n", Module1.GetHandleTarget((gcroot*)&support));
 
         Module1.__native_startup_state = __enative_startup_state.__initializing;
         CrtImplementationDetails.LanguageSupport* t = &support;
@@ -154,7 +154,7 @@ public unsafe class ModuleTests : IDisposable
     [Fact]
     public void MessageHolderKeepsTheLastMessageUntilFreed()
     {
-        HandleHolder holder;
+        gcroot holder;
         Module1.AllocateHandle(&holder);
         Assert.Null(Module1.GetHandleTarget(&holder));
         Module1.SetHandleTarget(&holder, "first");
@@ -162,7 +162,7 @@ public unsafe class ModuleTests : IDisposable
         Assert.Equal("second", Module1.GetHandleTarget(&holder));
         Module1.FreeHandle(&holder);
         Assert.Equal(0, *(int*)&holder);
-        HandleHolder* t = &holder;
+        gcroot* t = &holder;
         Assert.Throws<InvalidOperationException>(() => Module1.GetHandleTarget(t));
     }
 

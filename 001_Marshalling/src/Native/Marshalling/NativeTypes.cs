@@ -4,10 +4,11 @@ using Microsoft.VisualC;
 
 namespace Native.Marshalling
 {
-	// Placeholders for the native (Win32, MFC, ATL and C runtime) types of the program's native half,
-	// which stubs/Windows stands in for. Sizes cover the offsets the code reads: a window's handle at
-	// +32, the wait and end dialogs' tick count at +116, the add-ins dialog's icon at +356, the
-	// platform ID at +16 of _OSVERSIONINFOA and the exe name at +44 of tagPROCESSENTRY32.
+	// Placeholders for the native (Win32, MFC, ATL, C runtime and C++/CLI gcroot) types of the
+	// program's native half, which stubs/Windows stands in for. Sizes cover the offsets the code
+	// reads: a window's handle at +32, the wait and end dialogs' tick count at +116, the add-ins
+	// dialog's icon at +356, the platform ID at +16 of _OSVERSIONINFOA and the exe name at +44 of
+	// tagPROCESSENTRY32.
 	[StructLayout(LayoutKind.Sequential, Size = 40), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CWnd { }
 	[StructLayout(LayoutKind.Sequential, Size = 40), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CDialog { }
 	[StructLayout(LayoutKind.Sequential, Size = 40), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CAboutDlg { }
@@ -16,7 +17,7 @@ namespace Native.Marshalling
 	[StructLayout(LayoutKind.Sequential, Size = 364), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CDorvaTroDlg { }
 	[StructLayout(LayoutKind.Sequential, Size = 148), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct _OSVERSIONINFOA { }
 	[StructLayout(LayoutKind.Sequential, Size = 304), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct tagPROCESSENTRY32 { }
-	[StructLayout(LayoutKind.Sequential, Size = 4), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct HandleHolder { }
+	[StructLayout(LayoutKind.Sequential, Size = 4), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct gcroot { }
 	[StructLayout(LayoutKind.Sequential, Size = 4), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CWinApp { }
 	[StructLayout(LayoutKind.Sequential, Size = 4), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CDorvaTroApp { }
 	[StructLayout(LayoutKind.Sequential, Size = 4), MiscellaneousBits(64), NativeCppClass, DebugInfoInPDB] internal struct CWinThread { }
