@@ -1207,7 +1207,7 @@ internal unsafe partial class Module1
         }
         catch
         {
-            ThrowNestedModuleLoadException(innerException, (System.Exception)null);
+            ThrowNestedModuleLoadException(innerException, null);
         }
     }
 
@@ -1254,9 +1254,9 @@ internal unsafe partial class Module1
         {
             if (incremented)
             {
-                ReleaseAfterFailure(t, (System.Exception)null);
+                ReleaseAfterFailure(t, null);
             }
-            ThrowModuleLoadException(GetHandleTarget((gcroot *)t), (System.Exception)null);
+            ThrowModuleLoadException(GetHandleTarget((gcroot *)t), null);
         }
     }
 
@@ -1332,7 +1332,7 @@ internal unsafe partial class Module1
         if (gcHandleCookie != null)
         {
             nint handle = new System.IntPtr(gcHandleCookie);
-            return (System.ValueType)GCHandle.FromIntPtr(handle);
+            return GCHandle.FromIntPtr(handle);
         }
         return null;
     }
