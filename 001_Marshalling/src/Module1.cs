@@ -692,20 +692,14 @@ internal unsafe partial class Module1
         }
         else
         {
-            // Example: shown at tick 5000 and hidden at tick 5600, the loop sleeps until the tick
-            // passes 7000, about 14 sleeps of 100 ms. If 2000 ms have already passed, hiding goes
-            // ahead with no wait.
             if ((uint)(*(int *)((byte *)t + 116) + 2000) > GetTickCount())
             {
                 while ((uint)(*(int *)((byte *)t + 116) + 2000) > GetTickCount())
                 {
-                    // The 100 ms sleeps can add up to about 100 ms past the deadline. The calling
-                    // thread does nothing else while it waits.
                     Sleep(100u);
                 }
             }
         }
-        // The default handler runs in both cases; when hiding, it runs only after the wait.
         CallDefaultHandler((CWnd *)t);
     }
 
@@ -853,7 +847,6 @@ internal unsafe partial class Module1
 
     internal static HICON__ * GetDialogIcon(CDorvaTroDlg * t)
     {
-        // The icon handle is read from offset 356 of the dialog object.
         return *(HICON__ **)((byte *)t + 356);
     }
 
@@ -968,8 +961,6 @@ internal unsafe partial class Module1
                 break;
             }
         }
-        // Base routing runs after the groups are brought in step, so any handler it reaches sees
-        // the synced states.
         int retVal = BaseOnCommand((CWnd *)t, wParam, lParam);
         UpdateAddinsDialog(t);
         return retVal;
@@ -1065,7 +1056,6 @@ internal unsafe partial class Module1
         }
         else
         {
-            // Reached only when HasProcessExitList() is false or perProcessStarted is set.
             result = IsNativeStarted() && !(nativeStartedFromClassConstructor) && (__native_startup_state == __enative_startup_state.__uninitialized);
         }
         return result;
@@ -1168,13 +1158,7 @@ internal unsafe partial class Module1
     {
         if (unloadEventArmed != 0 && Interlocked.Exchange(ref exitGuard, 1) == 0)
         {
-            // Each exit that gets past the gate takes one off the shared load count, and only the
-            // call that brings it to zero runs UninitializeDefaultDomain(). With a count of 2, the
-            // first exit leaves 1 and skips UninitializeDefaultDomain(); the second reaches 0 and
-            // runs it.
             bool lastDomain = Interlocked.Decrement(ref loadCount) == 0;
-            // The app exit callback runs for every exit that passes the gate, always before
-            // UninitializeDefaultDomain().
             _app_exit_callback();
             if (lastDomain)
             {
@@ -1242,8 +1226,6 @@ internal unsafe partial class Module1
         }
         catch (System.Exception exception)
         {
-            // The count is given back before the load error is raised, so a failed start never
-            // leaves loadCount one too high.
             if (incremented)
             {
                 ReleaseAfterFailure(t, exception);
