@@ -711,14 +711,14 @@ internal unsafe partial class Module1
         return CreateDialogFromTemplate(t, (sbyte *)(ushort)nIDTemplate, pParentWnd);
     }
 
-    internal static void EnableParentWindow(CWnd * t)
+    internal static void EndModalState(CWnd * t)
     {
         // Uses the window handle kept at offset 32 of t, the same field SendWindowMessage reads.
         // It enables t's own window.
         EnableWindow(*(HWND__ **)((byte *)t + 32), 1);
     }
 
-    internal static void DisableParentWindow(CWnd * t)
+    internal static void BeginModalState(CWnd * t)
     {
         // Disables t's own window through the handle at offset 32.
         EnableWindow(*(HWND__ **)((byte *)t + 32), 0);
@@ -1065,7 +1065,7 @@ internal unsafe partial class Module1
     /// Each Reset method puts one start-up or shutdown field back to its starting value. Resetting
     /// unloadEventArmed or exitGuard changes whether OnProcessExit acts again.
     /// </summary>
-    internal static void ResetExitCounter()
+    internal static void ResetUnloadEventArmed()
     {
         unloadEventArmed = 0;
     }

@@ -18,7 +18,7 @@ public unsafe class ModuleTests : IDisposable
         while (Module1.HasHandle()) Module1.FreeLockObject();
         Module1.lockDepth = 0;
         Module1.loadCount = 0;
-        Module1.ResetExitCounter();
+        Module1.ResetUnloadEventArmed();
         Module1.ResetExitFlag();
         Module1.__onexitbegin_m = Module1.__onexitend_m = null;
         Module1.__onexitbegin_app_domain = Module1.__onexitend_app_domain = null;
