@@ -85,8 +85,6 @@ Public Class vbTrustInstaller
         If swWEP = 1 Then
             '' 証明書の公開キー（Windows サーバー用)
             Dim entry As New AddInSecurityEntry(uriManifest, RSA_PublicKey_W)
-            ' Only one entry is added per call, because the three swWEP checks cannot match
-            ' together.
             UserInclusionList.Add(entry)
         End If
         '' WEP対応後、レジストリ登録
@@ -96,8 +94,6 @@ Public Class vbTrustInstaller
             Dim entry As New AddInSecurityEntry(uriManifest, RSA_PublicKey_E)
             UserInclusionList.Add(entry)
         End If
-        ' Any swWEP value other than 1, 2 or 3 adds nothing and raises no error. Each value
-        ' pairs the same manifest Uri with a different public key.
         If swWEP = 3 Then
             '' 証明書の公開キー（パブ）
             Dim entry As New AddInSecurityEntry(uriManifest, RSA_PublicKey_P)
