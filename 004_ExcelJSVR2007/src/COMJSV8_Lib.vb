@@ -552,7 +552,7 @@ L1:
         On Error GoTo L1
         Dim ret As Boolean
         Dim bNoneTargetShape(10) As Long, bTrans(10) As Long, nBorderColor1(10) As Long, nBorderColor2(10) As Long
-        Dim objShape_Renamed As Excel.Shape
+        Dim objShape As Excel.Shape
         Dim TrnsMd As String
 
         If Fix(Val(oExcel.Application.Version)) < 9 Then
@@ -567,11 +567,11 @@ L1:
         ret = True
         ' Covers text boxes, autoshapes and callouts. The first failing shape stops the loop, so
         ' later shapes stay untranslated.
-        For Each objShape_Renamed In ASObj.Shapes
-            If objShape_Renamed.Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Or objShape_Renamed.Type = Microsoft.Office.Core.MsoShapeType.msoAutoShape _
-             Or objShape_Renamed.Type = Microsoft.Office.Core.MsoShapeType.msoCallout Then
-                If objShape_Renamed.Type <> Microsoft.Office.Core.MsoShapeType.msoGroup Then
-                    ret = TransAutoShape_Sub(objShape_Renamed)
+        For Each objShape In ASObj.Shapes
+            If objShape.Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Or objShape.Type = Microsoft.Office.Core.MsoShapeType.msoAutoShape _
+             Or objShape.Type = Microsoft.Office.Core.MsoShapeType.msoCallout Then
+                If objShape.Type <> Microsoft.Office.Core.MsoShapeType.msoGroup Then
+                    ret = TransAutoShape_Sub(objShape)
                     If ret = False Then
                         GoTo L1
                     End If
