@@ -13,7 +13,7 @@ Module JSV8TransCJSel
         '//２重起動チェック
         lngRet = JSWordKjdllState(w_hWnd, _
                                 L_Select(regDataNew.nCJJC_Sel), _
-                                CStr("Set"), _
+                                "Set", _
                                 "MutexTrans", 1000)
 
         ' A nonzero result aborts; this path skips JSWordClose but still makes the MutexTrans Get
@@ -23,7 +23,7 @@ Module JSV8TransCJSel
         If lngRet <> 0 Then
             lngRet = JSWordKjdllState(w_hWnd, _
                                     L_Select(regDataNew.nCJJC_Sel), _
-                                    CStr("Get"), _
+                                    "Get", _
                                     "MutexTrans", 0)
 
             Exit Sub
@@ -61,7 +61,7 @@ JSV8TransCJSel_EXIT:
 
         lngRet = JSWordKjdllState(w_hWnd, _
                                 L_Select(regDataNew.nCJJC_Sel), _
-                               CStr("Get"), _
+                               "Get", _
                                "MutexTrans", 0)
 
     End Sub
@@ -100,7 +100,7 @@ JSV8TransCJSel_EXIT:
             Else
                 lngRet = JSWordKjdllState(w_hWnd, _
                                     L_Select(regDataNew.nCJJC_Sel), _
-                                   CStr("Set"), "ClipTransInvoke", 1)
+                                   "Set", "ClipTransInvoke", 1)
                 ' The copy, sheet name and address are taken before Worksheets.Add, which makes
                 ' the new sheet active.
                 oExcel.Selection.Copy()
@@ -241,7 +241,7 @@ JESelectHidden_Error2:
 
                         lngRet = JSWordKjdllState(w_hWnd, _
                                                 L_Select(regDataNew.nCJJC_Sel), _
-                                               CStr("Set"), "ClipTransInvoke", 1)
+                                               "Set", "ClipTransInvoke", 1)
 
                         selrange.Copy()
 
@@ -375,7 +375,7 @@ JESelectHidden_Error2:
                         '２バイト以上ならば
                         lngRet = JSWordKjdllState(w_hWnd, _
                                                 L_Select(regDataNew.nCJJC_Sel), _
-                                               CStr("Set"), "ClipTransInvoke", 1)
+                                               "Set", "ClipTransInvoke", 1)
                         selrange.Copy()
                         lngRetCode = JSWordClipTransClip(w_hWnd, _
                                                          L_Select(regDataNew.nCJJC_Sel), _
