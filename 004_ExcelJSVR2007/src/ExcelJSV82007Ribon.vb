@@ -398,7 +398,7 @@ L0:
                 BSRSelBtn.Label = "範囲指定翻訳▼"
         End Select
         'プレパレーションの作成
-        JL4RegWriteString("TransPreParations", "GO", -2147483647, "Software\Quatevel\ExciteOffice\EXCEL")
+        JL4RegWriteString("TransPreParations", "GO", HKEY_CURRENT_USER, "Software\Quatevel\ExciteOffice\EXCEL")
         'プレパレーションの呼出を行う
         Dim nTransRemain As Integer = JSWordCallTransRemains()
         ' A negative result means no usage figure is available, and the tip keeps its previous

@@ -289,7 +289,7 @@ JESelectHidden_Error2:
             Next
 
         Catch ex As Exception
-            MsgBox(ex.Message, 0 + 0, "Excel アドイン")
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Excel アドイン")
 
         End Try
 
@@ -418,7 +418,7 @@ JESelectHidden_Error2:
             Next
 
         Catch ex As Exception
-            MsgBox(ex.Message, 0 + 0, "Excel アドイン")
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Excel アドイン")
         End Try
 
 JESelectTransChu_EXIT:
