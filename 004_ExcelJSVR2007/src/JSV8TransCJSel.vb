@@ -332,11 +332,9 @@ JESelectHidden_Error2:
         Dim i As Integer
         Dim Form As New COMJSV8_TransKeikaDlg
         Dim JSV_CompForm As New COMJSV8_CompleteDialog
-        Dim flgTransOK As Boolean
+        Dim flgTransFailed As Boolean
 
-        ' In this function flgTransOK True means a cell failed, the reverse of JESelTrans; it
-        ' decides between returning 0 and showing the failure message.
-        flgTransOK = False
+        flgTransFailed = False
         sheet = oExcel.ActiveSheet
 
         Dim selection As Excel.Range
@@ -366,7 +364,7 @@ JESelectHidden_Error2:
 
                     '取消しボタンチェック 
                     If Form.bSelTransFlag = True Then
-                        ' Cancel leaves flgTransOK False, so the function returns 0 with no
+                        ' Cancel leaves flgTransFailed False, so the function returns 0 with no
                         ' failure message.
                         GoTo JESelectTransChu_EXIT
                     End If
@@ -401,18 +399,18 @@ JESelectHidden_Error2:
                                 My.Computer.Clipboard.Clear()
                             Catch ex As Exception
                                 '翻訳に失敗したセルがあるかもしれない
-                                flgTransOK = True
+                                flgTransFailed = True
                             End Try
                         Else
                             '翻訳に失敗したセルがあるかもしれない
-                            flgTransOK = True
+                            flgTransFailed = True
                             Exit For
                         End If
                     End If
                 Catch ex As Exception
                     ' Any other error in a cell stops the loop and reports failure, unlike a
                     ' failed write above, which also reports failure but goes on to the next cell.
-                    flgTransOK = True
+                    flgTransFailed = True
                     Exit For
                 End Try
             Next
@@ -425,7 +423,7 @@ JESelectTransChu_EXIT:
 
         Form.Atoshimatu()
 
-        If Not flgTransOK Then
+        If Not flgTransFailed Then
             JESelTransOnly = 0
         Else
             MsgBox("選択された範囲の翻訳に失敗しました。セル単位で範囲選択してください。", MsgBoxStyle.OkOnly, "アドイン翻訳")
