@@ -383,10 +383,9 @@ JESelectHidden_Error2:
                         If lngRetCode > 0 Then
                             Try
                                 strTextBuf = My.Computer.Clipboard.GetText
-                                Dim row As Integer
-                                For row = 1 To Len(strTextBuf)
-                                    If Asc(Mid(strTextBuf, row, 1)) = 13 Then
-                                        Mid(strTextBuf, row, 1) = " "
+                                For i = 1 To Len(strTextBuf)
+                                    If Asc(Mid(strTextBuf, i, 1)) = 13 Then
+                                        Mid(strTextBuf, i, 1) = " "
                                     End If
                                 Next
                                 '20100722
