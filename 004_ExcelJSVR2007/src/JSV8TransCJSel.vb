@@ -69,7 +69,6 @@ JSV8TransCJSel_EXIT:
     'Checklick="TRUE" の時は ClipTrans非表示で範囲選択呼び出し
     Public Function TransJESelWithHiddenSheet() As Long
         Dim sheet As Excel.Worksheet
-        Dim strTmpWbook As String
         Dim strSheetName As String
         Dim strWhere As String
         Dim lngRet As Long
@@ -106,7 +105,7 @@ JSV8TransCJSel_EXIT:
                 oExcel.Selection.Copy()
 
                 'シート名称・アドレスの控え。
-                strTmpWbook = oExcel.ActiveSheet.Name
+                strSheetName = oExcel.ActiveSheet.Name
                 strWhere = oExcel.ActiveWindow.RangeSelection.Address()
 
                 '新しいシートを追加し、名前を変更する。
@@ -127,7 +126,7 @@ JSV8TransCJSel_EXIT:
                 ' copied from, never written.
                 sheet.Range(strWhere).Cut()
 
-                oExcel.Worksheets(strTmpWbook).Activate()
+                oExcel.Worksheets(strSheetName).Activate()
 
                 ' Very hidden keeps the sheet out of the Unhide list; it is deleted at the start
                 ' of the next run.
