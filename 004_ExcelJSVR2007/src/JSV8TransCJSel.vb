@@ -203,7 +203,7 @@ JESelectHidden_Error2:
         Dim lngRet As Long, lngRetCode As Long
         Dim strTextBuf As String, StrError As String
         Dim i As Integer
-        Dim Form As New COMJSV8_TransKeikaDlg
+        Dim TKDlg As New COMJSV8_TransKeikaDlg
         Dim JSV_CompForm As New COMJSV8_CompleteDialog
         Dim flgTransOK As Boolean
 
@@ -212,7 +212,7 @@ JESelectHidden_Error2:
 
         flgTransOK = True
 
-        Form.Show()
+        TKDlg.Show()
 
         Dim selrange As Excel.Range
 
@@ -228,7 +228,7 @@ JESelectHidden_Error2:
                     ' bSelTransFlag.
                     Application.DoEvents()
 
-                    If Form.bSelTransFlag = True Then
+                    If TKDlg.bSelTransFlag = True Then
                         ' A cancel returns -1, so Handler shows no completion message.
                         flgTransOK = False
                         Exit For
@@ -293,7 +293,7 @@ JESelectHidden_Error2:
         End Try
 
         ' Reached on every exit from the loop, including cancel and errors.
-        Form.Atoshimatu()
+        TKDlg.Atoshimatu()
 
         If flgTransOK Then
             JESelTrans = 0
@@ -329,7 +329,7 @@ JESelectHidden_Error2:
         Dim objRange As Excel.Range
         Dim lngHanniPos As Long
         Dim i As Integer
-        Dim Form As New COMJSV8_TransKeikaDlg
+        Dim TKDlg As New COMJSV8_TransKeikaDlg
         Dim JSV_CompForm As New COMJSV8_CompleteDialog
         Dim flgTransFailed As Boolean
 
@@ -346,7 +346,7 @@ JESelectHidden_Error2:
 
         Dim flgCanceled As Boolean = False
 
-        Form.Show()
+        TKDlg.Show()
 
         'クリップボードクリア
         strTextBuf = JSWordClipErase()
@@ -362,7 +362,7 @@ JESelectHidden_Error2:
                     Application.DoEvents()
 
                     '取消しボタンチェック 
-                    If Form.bSelTransFlag = True Then
+                    If TKDlg.bSelTransFlag = True Then
                         ' Cancel leaves flgTransFailed False, so the function returns 0 with no
                         ' failure message.
                         GoTo JESelectTransChu_EXIT
@@ -419,7 +419,7 @@ JESelectHidden_Error2:
 
 JESelectTransChu_EXIT:
 
-        Form.Atoshimatu()
+        TKDlg.Atoshimatu()
 
         If Not flgTransFailed Then
             JESelTransOnly = 0
