@@ -30,7 +30,7 @@ Module JSV8TransCJBook
         Dim strSheetname As String
         Dim oBook As Excel.Workbook
 
-        Dim errBook As Excel.Workbook
+        Dim srcBook As Excel.Workbook
 
         Dim wWmhm As Long
 
@@ -83,7 +83,7 @@ Module JSV8TransCJBook
         Else
             If regDataNew.bCreateBook Then
                 Try
-                    errBook = oExcel.ActiveWorkbook
+                    srcBook = oExcel.ActiveWorkbook
                     bFlag = True
                     oExcel.Application.ScreenUpdating = False
                     ' Each sheet's visibility is saved and forced visible before copying, then
@@ -109,7 +109,7 @@ Module JSV8TransCJBook
                     ' Uses the copy's sheet count for the source book, since both hold the same
                     ' sheets.
                     For i = 1 To oExcel.Worksheets.Count
-                        objWorksheetFirst = errBook.Worksheets(i)
+                        objWorksheetFirst = srcBook.Worksheets(i)
                         objWorksheetFirst.Visible = aiVisible(i)
                     Next
                     oExcel.Application.ScreenUpdating = True
