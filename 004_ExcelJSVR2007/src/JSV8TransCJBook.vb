@@ -247,7 +247,7 @@ JSV8TransCJBook_EXIT:
         Dim objWorksheetFirst As Excel.Worksheet 'ワークシートオブジェクト 処理実行ワークシート
         Dim objRangeKai As Excel.Range 'レンジオブジェクト(4224文字以下)：文書階層セル(左端)
         Dim str As String 'String変数
-        Dim strHypertext As String
+        Dim strGoSetting As String
         Dim iCount As Long 'Long変数 文書のNo
         Dim bFlag As Boolean
         Dim objRange As Excel.Range
@@ -258,7 +258,7 @@ JSV8TransCJBook_EXIT:
         objWorksheetFirst = oExcel.ActiveSheet
         objRange = objWorksheetFirst.UsedRange
 
-        strHypertext = ""
+        strGoSetting = ""
         bFlag = True
 
         iCount = 0
@@ -273,8 +273,8 @@ JSV8TransCJBook_EXIT:
                     Return -1
                 End If
             Else
-                bFlag = JL4RegReadString("FileTransGoSetting", strHypertext, HKEY_CURRENT_USER, "Software\Quatevel\jSeoulV8")
-                If strHypertext = "STOP" Then
+                bFlag = JL4RegReadString("FileTransGoSetting", strGoSetting, HKEY_CURRENT_USER, "Software\Quatevel\jSeoulV8")
+                If strGoSetting = "STOP" Then
                     Return -1
                 End If
                 ' The position is cumulative: with 120 cells done on earlier sheets, the 5th cell
