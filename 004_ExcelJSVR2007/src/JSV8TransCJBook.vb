@@ -32,7 +32,7 @@ Module JSV8TransCJBook
 
         Dim srcBook As Excel.Workbook
 
-        Dim wWmhm As Long
+        Dim lngRet As Long
 
         TKDlg = New COMJSV8_TransKeikaDlg
 
@@ -161,7 +161,7 @@ Module JSV8TransCJBook
         If Not bBatch Then
             TKDlg.Show()
         Else
-            wWmhm = PostMessage(w_hWnd, WM_OFFICE_MESS, OFF_MESS_PROGRESS_MAX, iProgressEnd)
+            lngRet = PostMessage(w_hWnd, WM_OFFICE_MESS, OFF_MESS_PROGRESS_MAX, iProgressEnd)
         End If
 
         strSheetname = ""
@@ -243,7 +243,7 @@ JSV8TransCJBook_EXIT:
     Public Function JESelTransBook(ByVal TKDlg As COMJSV8_TransKeikaDlg) As Long
         On Error GoTo L0
 
-        Dim Kitei_Flag As Long
+        Dim lngRet As Long
         Dim objWorksheetFirst As Excel.Worksheet 'ワークシートオブジェクト 処理実行ワークシート
         Dim objRangeKai As Excel.Range 'レンジオブジェクト(4224文字以下)：文書階層セル(左端)
         Dim str As String 'String変数
@@ -279,7 +279,7 @@ JSV8TransCJBook_EXIT:
                 End If
                 ' The position is cumulative: with 120 cells done on earlier sheets, the 5th cell
                 ' here posts 125.
-                Kitei_Flag = PostMessage(w_hWnd, WM_OFFICE_MESS, OFF_MESS_PROGRESS_POS, iProgressPast + iCount)
+                lngRet = PostMessage(w_hWnd, WM_OFFICE_MESS, OFF_MESS_PROGRESS_POS, iProgressPast + iCount)
             End If
             ' Empty cells and numeric values are left untouched.
             If objRangeKai.Text <> "" And Not IsNumeric(objRangeKai.Value) Then
@@ -288,9 +288,9 @@ JSV8TransCJBook_EXIT:
                 objRangeKai.Copy()
 
                 'アドイン翻訳
-                Kitei_Flag = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 2)
+                lngRet = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 2)
 
-                If Kitei_Flag > 0 Then
+                If lngRet > 0 Then
 
                     str0 = My.Computer.Clipboard.GetText()
 
