@@ -697,8 +697,7 @@ L1:
                         If b = False Then
                             s = s + 1
                         End If
-                        ' Mid takes Integer positions, while e and s are Long.
-                        te = Mid(objShape.TextEffect.Text, CInt(e), CInt(s))
+                        te = Mid(objShape.TextEffect.Text, e, s)
                         'ﾃｷｽﾄｸﾘｽｯﾌﾟﾎﾞｰﾄﾞに転送
                         My.Computer.Clipboard.Clear()
                         My.Computer.Clipboard.SetText(te)
