@@ -498,7 +498,6 @@ L0:
                         End If
                         'ﾃｷｽﾄｸﾘｽｯﾌﾟﾎﾞｰﾄﾞから取り出し
                         te = My.Computer.Clipboard.GetText()
-                        ' Clearing after the read leaves no translated text on the clipboard.
                         My.Computer.Clipboard.Clear() 'クリップボードクリア
                         If Len(te) > 0 Then
                             ' Scan for the first NUL, which ends the usable result. If there is

@@ -447,8 +447,6 @@ L0:
         On Error GoTo L0
         Dim dlg As New COMJSV8_TMSel()
         dlg.ShowDialog()
-        ' Only an OK result changes the selection and its saved value. Cancel leaves both as they
-        ' were.
         If dlg.DialogResult = DialogResult.OK Then
             nCJ_JCSel = dlg.TMListBox.SelectedIndex + 1
             regDataNew.nCJJC_Sel = nCJ_JCSel

@@ -281,7 +281,6 @@ JSV8TransCJBook_EXIT:
                 ' here posts 125.
                 lngRet = PostMessage(w_hWnd, WM_OFFICE_MESS, OFF_MESS_PROGRESS_POS, iProgressPast + iCount)
             End If
-            ' Empty cells and numeric values are left untouched.
             If objRangeKai.Text <> "" And Not IsNumeric(objRangeKai.Value) Then
                 'バイリンガル用セル挿入
                 str = JSWordClipErase()

@@ -38,7 +38,6 @@ Module JSV8TransCJSel
         If regDataNew.bSelToClipboard = True Then
             If TransJESelWithHiddenSheet() = 0 Then
                 If regDataNew.bDisplayCompleteMessage = True Then
-                    ' Shown only when the run returned 0, so not after cancel or failure.
                     JSV_CompForm.ShowDialog()
                 End If
             End If
@@ -234,7 +233,6 @@ JESelectHidden_Error2:
                         Exit For
                     End If
 
-                    ' Empty and numeric cells are left untouched.
                     If selrange.Text <> "" And IsNumeric(selrange.Value) = False Then
                         '２バイト以上ならば
 
