@@ -4,10 +4,9 @@ Option Explicit On
 Imports Microsoft.VisualBasic
 Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Interop
-Partial Module COMJSV8_AllTrans
+Module COMJSV8_AllTrans
     Private Declare Auto Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal LParam As IntPtr) As Long
 
-    Private Const HKEY_CURRENT_USER As Long = &H80000001
     Private Const WM_USER As Integer = &H400
     ''' <summary>
     ''' wParam of the WM_USER + 22 progress message: 1 sets the maximum, 2 the current position.
@@ -78,7 +77,7 @@ Partial Module COMJSV8_AllTrans
 
             ' Ｖ－ＳＥＯＵＬ　起動処理（Accelerator -> VR2005 Word Window Handle)
             Response = JSWordAppInitial(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 1)
-            If Response <> 0 Then
+            If Response <> CODE_SUCCESS Then
                 GoTo ExitMain
             End If
 

@@ -594,7 +594,7 @@ Err_Proc:
 
         'TransPreParationsにGOは必要ないが、ExJSWordCallTransRemainsも走らないとご利用率が取れないため、
         '苦肉の策でダミー
-        JL4RegWriteString("TransPreParations", "GO", -2147483647, "Software\Quatevel\ExciteOffice\WORD")
+        JL4RegWriteString("TransPreParations", "GO", HKEY_CURRENT_USER, "Software\Quatevel\ExciteOffice\WORD")
 
         ' A negative result means no rate is available, and the SuperTip keeps its previous text.
         ' A result of 42 would show "翻訳ご利用率： 42%".
