@@ -43,7 +43,7 @@ Module COMJSV8_AllTrans
         '----------------------------------------------
         ' Form宣言
         '----------------------------------------------
-        Dim resID As COMJSV8_AssertDialog = New COMJSV8_AssertDialog
+        Dim AssertDlg As COMJSV8_AssertDialog = New COMJSV8_AssertDialog
         Dim Ssh_Rtn_Uni_SW As Boolean
         Dim startPos As Object
         Dim TransKeikaDlg As COMJSV8_TransKeikaDlg
@@ -84,7 +84,7 @@ Module COMJSV8_AllTrans
             ' Assert module.
             If bBatch = False Then
                 If regDataNew.bCreateBook = False And regDataNew.bDisplayAlert Then
-                    resID.ShowDialog()
+                    AssertDlg.ShowDialog()
                     If gbCanceled Then
                         intRet = JSWordClose(L_Select(regDataNew.nCJJC_Sel))
                         GoTo ExitMain
@@ -209,13 +209,13 @@ Module COMJSV8_AllTrans
                     buhin = True
                 End If
 
-                Dim wksParaRange As Object
+                Dim wksInTable As Object
                 ' Paragraphs inside tables are skipped here and handled by TransTables.
-                wksParaRange = oWord.ActiveDocument.Paragraphs(i).Range.Information(Word.WdInformation.wdWithInTable)
+                wksInTable = oWord.ActiveDocument.Paragraphs(i).Range.Information(Word.WdInformation.wdWithInTable)
                 If oWord.ActiveDocument.ActiveWindow.View.ShowAll = False Then
                     oWord.ActiveDocument.ActiveWindow.View.ShowAll = True
                 End If
-                If Not wksParaRange Then
+                If Not wksInTable Then
                     bRet = ATOneParagraphProc(oWord.ActiveDocument.Paragraphs(i), i, wCnt, MaisuuCount, buhin, False, False, False)
                     If bRet = False Then
                         GoTo EndTrans
@@ -458,14 +458,14 @@ ExitMain:
             ' From Start
             Dim startNo As Long
             Dim endNo As Long
-            Dim nrii As Long
+            Dim k As Long
             startNo = 0
             ' Leading control characters are counted so the range can start after them. Chr(2),
             ' the note reference mark, and Chr(7), the end-of-cell mark, stop the count, so they
             ' stay inside the range.
-            For nrii = 1 To Len(strTextProc)
-                If (Mid(strTextProc, nrii, 1) >= Chr(0) And Mid(strTextProc, nrii, 1) < Space(1)) And Not Mid(strTextProc, nrii, 1) = Chr(2) And Not Mid(strTextProc, nrii, 1) = Chr(7) Then
-                    startNo = nrii
+            For k = 1 To Len(strTextProc)
+                If (Mid(strTextProc, k, 1) >= Chr(0) And Mid(strTextProc, k, 1) < Space(1)) And Not Mid(strTextProc, k, 1) = Chr(2) And Not Mid(strTextProc, k, 1) = Chr(7) Then
+                    startNo = k
                 Else
                     Exit For
                 End If
@@ -484,20 +484,20 @@ ExitMain:
             ' there, but a Chr(7) end-of-cell mark is trimmed as well, and a Chr(2) note reference
             ' turns off the line-feed conversion in ATResTextEdit. Example: "abc" & Chr(13) loses
             ' one character.
-            For nrii = Len(Wks_MyRange.Text) To 1 Step -1
-                If (Mid(Wks_MyRange.Text, nrii, 1) >= Chr(0) And Mid(Wks_MyRange.Text, nrii, 1) < Space(1)) And Not Mid(Wks_MyRange.Text, nrii, 1) = Chr(2) And Not Mid(Wks_MyRange.Text, nrii, 1) = Chr(7) Then
-                    If Asc(Mid(Wks_MyRange.Text, nrii, 1)) <> 10 Then
+            For k = Len(Wks_MyRange.Text) To 1 Step -1
+                If (Mid(Wks_MyRange.Text, k, 1) >= Chr(0) And Mid(Wks_MyRange.Text, k, 1) < Space(1)) And Not Mid(Wks_MyRange.Text, k, 1) = Chr(2) And Not Mid(Wks_MyRange.Text, k, 1) = Chr(7) Then
+                    If Asc(Mid(Wks_MyRange.Text, k, 1)) <> 10 Then
                         startNo += 1
                     End If
                 Else
                     If IsTable = False Then
                         Exit For
                     Else
-                        If Asc(Mid(Wks_MyRange.Text, nrii, 1)) = 2 Then
+                        If Asc(Mid(Wks_MyRange.Text, k, 1)) = 2 Then
                             bDownAllow = False
                         End If
                     End If
-                    If Asc(Mid(Wks_MyRange.Text, nrii, 1)) = 7 Then ' header cellは一つですよ。修正
+                    If Asc(Mid(Wks_MyRange.Text, k, 1)) = 7 Then ' header cellは一つですよ。修正
                         ' For ... Stepのところ 
                         startNo += 1
                     End If
@@ -934,9 +934,9 @@ Err_Exec:
         ' first character of L_Select(...) is "1", it always returns False, so all text is
         ' translated.
         Dim i_aa As Integer
-        Dim j_bb As Integer
+        Dim j As Integer
         Dim strTemp As String
-        Dim Ssh_Rtn_Uni_SW As Boolean
+        Dim AsciiOnlySw As Boolean
 
         If Left(L_Select(regDataNew.nCJJC_Sel), 1) = "1" Then
             ChkStrAlphaNumeric = False
@@ -944,19 +944,19 @@ Err_Exec:
         End If
         On Error GoTo Err_Exec
         ' 項目に関するtrue/false判断
-        Ssh_Rtn_Uni_SW = True
-        For j_bb = 1 To chkStr.Length
+        AsciiOnlySw = True
+        For j = 1 To chkStr.Length
             '***** Add Start 2008.09.17 *****
-            strTemp = Mid(chkStr, j_bb, 1)
+            strTemp = Mid(chkStr, j, 1)
             If ((strTemp >= Chr(32) And strTemp <= Chr(127)) Or strTemp = "　") Then
             Else
-                Ssh_Rtn_Uni_SW = False
+                AsciiOnlySw = False
                 Exit For
             End If
             '***** Add End 2008.09.17 *****
         Next
 
-        ChkStrAlphaNumeric = Ssh_Rtn_Uni_SW
+        ChkStrAlphaNumeric = AsciiOnlySw
 
         Exit Function
 Err_Exec:
@@ -1011,13 +1011,13 @@ Err_Exec:
     '* Maintenance  :
     '*                                        ( ERR ) 2007/02/14
     '***************************************************************************
-    Private Sub ATSelLangFont(ByVal WMyRange As Word.Range, ByVal PP_Sw As Boolean)
-        ' With PP_Sw True, applies the index 1 language and font, using the East Asian properties
-        ' unless the last character of L_Select(...) is "1". With PP_Sw False, applies index 2,
+    Private Sub ATSelLangFont(ByVal WMyRange As Word.Range, ByVal bTargetLang As Boolean)
+        ' With bTargetLang True, applies the index 1 language and font, using the East Asian properties
+        ' unless the last character of L_Select(...) is "1". With bTargetLang False, applies index 2,
         ' decides by the first character instead, and also sets italics. Errors are ignored.
         On Error GoTo Err_Exec
 
-        If PP_Sw = True Then
+        If bTargetLang = True Then
             If Right(L_Select(regDataNew.nCJJC_Sel), 1) <> "1" Then
                 WMyRange.LanguageIDFarEast = CType(L_Select_LangID(regDataNew.nCJJC_Sel, 1), Word.WdLanguageID)
                 WMyRange.Font.NameFarEast = L_Select_Font(regDataNew.nCJJC_Sel, 1)
@@ -1125,7 +1125,7 @@ LE_ControlCut_Err:
         LE_ControlCut = PstrText
     End Function
     '***************************************************************************
-    '* Function Name: Private Sub ATFEC_Proc(Ssh_Rtn_Uni_SW As Boolean)
+    '* Function Name: Private Sub ATFEC_Proc(bTargetLang As Boolean)
     '* Argument     :
     '* Return Value :
     '* Function     :
@@ -1133,16 +1133,16 @@ LE_ControlCut_Err:
     '*                                        ( ERR )
     '***************************************************************************
     Private Sub ATFEC_Proc(ByVal WMyRange As Word.Range, ByVal WFESel As Long, ByVal WFENIndex As Long, _
-                         ByVal PP_Sw As Boolean)
+                         ByVal bTargetLang As Boolean)
         ' Works like ATSelLangFont, but for the note or comment selected by WFESel (1 footnote, 2
-        ' endnote, 3 comment) and WFENIndex. As there, PP_Sw False chooses by the first character of
+        ' endnote, 3 comment) and WFENIndex. As there, bTargetLang False chooses by the first character of
         ' L_Select(...); no italics are set here. Errors are ignored.
         Dim wksLangID As Long
         Dim wksFontName As String
 
         On Error GoTo Err_Exec
 
-        If PP_Sw = True Then
+        If bTargetLang = True Then
             wksLangID = L_Select_LangID(regDataNew.nCJJC_Sel, 1)
             wksFontName = L_Select_Font(regDataNew.nCJJC_Sel, 1)
 
@@ -1215,29 +1215,29 @@ Err_Exec:
     '* Maintenance  :
     '*                                         ( Add 2007/11/16 )
     '***************************************************************************
-    Private Sub ATFECStartEnd(ByVal WMyRange As Word.Range, ByVal Wk As Long, _
-                            ByRef Wlmo As Long, ByRef FEC_Count As Long, ByVal lmoSw As Integer)
-        ' Records kind, reference start and end, and note index in slot Wk, then advances Wlmo.
-        ' When Wlmo passes the count, the count is set to 0, which drops that kind from the
-        ' caller's choice. If the lookup raises, only FESel(Wk) has been set, and Wlmo does not
+    Private Sub ATFECStartEnd(ByVal WMyRange As Word.Range, ByVal WSlot As Long, _
+                            ByRef WFENIndex As Long, ByRef FEC_Count As Long, ByVal WFESel As Integer)
+        ' Records kind, reference start and end, and note index in slot WSlot, then advances WFENIndex.
+        ' When WFENIndex passes the count, the count is set to 0, which drops that kind from the
+        ' caller's choice. If the lookup raises, only FESel(WSlot) has been set, and WFENIndex does not
         ' move.
         On Error GoTo Err_Exec
 
-        FESel(Wk) = lmoSw
-        Select Case lmoSw
+        FESel(WSlot) = WFESel
+        Select Case WFESel
             Case 1
-                FENPos(Wk) = CType(WMyRange, Word.Range).Footnotes(Wlmo).Reference.Start
-                FENEPos(Wk) = CType(WMyRange, Word.Range).Footnotes(Wlmo).Reference.End
+                FENPos(WSlot) = WMyRange.Footnotes(WFENIndex).Reference.Start
+                FENEPos(WSlot) = WMyRange.Footnotes(WFENIndex).Reference.End
             Case 2
-                FENPos(Wk) = CType(WMyRange, Word.Range).Endnotes(Wlmo).Reference.Start
-                FENEPos(Wk) = CType(WMyRange, Word.Range).Endnotes(Wlmo).Reference.End
+                FENPos(WSlot) = WMyRange.Endnotes(WFENIndex).Reference.Start
+                FENEPos(WSlot) = WMyRange.Endnotes(WFENIndex).Reference.End
             Case 3
-                FENPos(Wk) = CType(WMyRange, Word.Range).Comments(Wlmo).Reference.Start
-                FENEPos(Wk) = CType(WMyRange, Word.Range).Comments(Wlmo).Reference.End
+                FENPos(WSlot) = WMyRange.Comments(WFENIndex).Reference.Start
+                FENEPos(WSlot) = WMyRange.Comments(WFENIndex).Reference.End
         End Select
-        FENIndex(Wk) = Wlmo
-        Wlmo = Wlmo + 1
-        If Wlmo > FEC_Count Then
+        FENIndex(WSlot) = WFENIndex
+        WFENIndex = WFENIndex + 1
+        If WFENIndex > FEC_Count Then
             FEC_Count = 0
         End If
         Exit Sub
@@ -1246,11 +1246,11 @@ Err_Exec:
     ''' <summary>
     ''' Builds name + language suffix + counter + extension and takes the first counter, from 1 to
     ''' 32767, whose file is not found in strPath. Example: "report.docx" with suffix S tries
-    ''' "reportS1.docx", then "reportS2.docx", and so on. strExitName returns the extension
+    ''' "reportS1.docx", then "reportS2.docx", and so on. strExtName returns the extension
     ''' including the dot, "" when the name has none. If every candidate exists, the last one is
     ''' returned; on error the result is "".
     ''' </summary>
-    Private Function CreateFileNameEx(ByVal strPath As String, ByVal strName As String, ByRef strExitName As String) As String
+    Private Function CreateFileNameEx(ByVal strPath As String, ByVal strName As String, ByRef strExtName As String) As String
         Dim i As Long
         Dim f As Long
         Dim wkStr As String
@@ -1263,13 +1263,13 @@ Err_Exec:
             End If
         Next
         If f = 1 Then f = Len(strName) + 1
-        strExitName = Right(strName, Len(strName) - f + 1)
+        strExtName = Right(strName, Len(strName) - f + 1)
         For i = 1 To 32767
             wkTemp = Left(strName, f - 1) + L_Select_LangExt(nCJ_JCSel) + Format(i)
             If f > 1 Then
-                wkTemp = wkTemp + strExitName
+                wkTemp = wkTemp + strExtName
             End If
-            If ExistFile(strPath, wkTemp, strExitName) = False Then
+            If ExistFile(strPath, wkTemp, strExtName) = False Then
                 Exit For
             End If
         Next
@@ -1280,18 +1280,18 @@ CreateFileNameEx_Err:
     End Function
 
     ''' <summary>
-    ''' Lists the files directly in strPath that match "*" &amp; strExitName and compares each full
+    ''' Lists the files directly in strPath that match "*" &amp; strExtName and compares each full
     ''' path with strPath and strName joined by the system's separator. Any error, such as a missing folder, returns
     ''' False.
     ''' </summary>
-    Public Function ExistFile(ByVal strPath As String, ByVal strName As String, ByVal strExitName As String) As Boolean
+    Public Function ExistFile(ByVal strPath As String, ByVal strName As String, ByVal strExtName As String) As Boolean
         Dim MyFileName As String
         Dim NoExiteCount As Long
         Dim wkFile As String
         On Error GoTo ExistFile_Err
 
         ExistFile = False
-        wkFile = "*" + strExitName
+        wkFile = "*" + strExtName
         MyFileName = System.IO.Path.Combine(strPath, strName)
         NoExiteCount = -1
         For Each foundFile As String In My.Computer.FileSystem.GetFiles( _
@@ -1476,7 +1476,7 @@ ErrorExit:
         ' the user answers No, or the copy cannot be written.
         Dim strPath As String
         Dim strFile As String
-        Dim strExitName As String
+        Dim strExtName As String
         Dim strMsg As String
 
         On Error Resume Next
@@ -1489,8 +1489,8 @@ ErrorExit:
             Exit Function
         End If
         strGenbunFullName = DocOld.FullName
-        strExitName = ""
-        strSaveName = CreateFileNameEx(strPath, strFile, strExitName)
+        strExtName = ""
+        strSaveName = CreateFileNameEx(strPath, strFile, strExtName)
         strMsg = "翻訳結果を以下のファイルに作成します。よろしいですか？" & vbCr & vbCr & "訳文ファイル: " & strPath & "\" & strSaveName
         If MsgBox(strMsg, vbQuestion + vbYesNo, "アドイン翻訳") = vbNo Then
             CreateFileClone = False

@@ -9,8 +9,8 @@ Module COMJSV8_SelTrans
         Dim frmTransLog As COMJSV8_TransKeikaDlg
         Dim bFoundChar As Boolean
 
-        Dim aaMethod As COMJSV8_AssertDialog
-        aaMethod = New COMJSV8_AssertDialog
+        Dim AssertDlg As COMJSV8_AssertDialog
+        AssertDlg = New COMJSV8_AssertDialog
         Dim cDlg As COMJSV8_CompleteDialog
         Dim bDisplayCompleteFlag As Boolean
 
@@ -25,7 +25,7 @@ Module COMJSV8_SelTrans
         Dim nParagraphCount As Long
 
         Dim Rng1 As Microsoft.Office.Interop.Word.Range
-        Dim rng3 As Microsoft.Office.Interop.Word.Range
+        Dim rngSel As Microsoft.Office.Interop.Word.Range
 
         Dim j As Long
         Dim k As Integer
@@ -57,7 +57,7 @@ Module COMJSV8_SelTrans
             ' The alert appears only in replace mode, the mode that changes the document.
             If (regDataNew.bSelToClipboard = False) Then
                 If (regDataNew.bDisplayAlert) Then
-                    aaMethod.ShowDialog()
+                    AssertDlg.ShowDialog()
                     If gbCanceled Then
                         GoTo PG_END2
                     End If
@@ -68,11 +68,11 @@ Module COMJSV8_SelTrans
             ' never ends the run.
             On Error Resume Next
 
-            rng3 = oWord.ActiveWindow.Selection.Range
+            rngSel = oWord.ActiveWindow.Selection.Range
             If (regDataNew.bSelToClipboard) Then
                 nParagraphCount = 1
             Else
-                nParagraphCount = rng3.Paragraphs.Count
+                nParagraphCount = rngSel.Paragraphs.Count
             End If
 
             frmTransLog.Show()
@@ -88,23 +88,23 @@ Module COMJSV8_SelTrans
                 End If
 
                 If (regDataNew.bSelToClipboard) Then
-                    Rng1 = rng3
+                    Rng1 = rngSel
                 Else
                     If nParagraphCount = 1 Then
-                        Rng1 = rng3
+                        Rng1 = rngSel
                     Else
                         ' The last paragraph runs from its start to the selection end, leaving
                         ' text after the selection alone. Earlier paragraphs use their full range,
                         ' which for the first can begin before the selection.
                         If j = nParagraphCount Then
-                            Rng1 = rng3
+                            Rng1 = rngSel
                             Rng1.SetRange(Rng1.Paragraphs.Item(j).Range.Start, Rng1.End)
                         Else
-                            Rng1 = rng3.Paragraphs.Item(j).Range
+                            Rng1 = rngSel.Paragraphs.Item(j).Range
                         End If
                     End If
                 End If
-                ' RngX below is the same object as Rng1, and as rng3 when assigned from it, so
+                ' RngX below is the same object as Rng1, and as rngSel when assigned from it, so
                 ' narrowing RngX moves Rng1. These bounds restore it at PG_NEXT.
                 lngOLS = Rng1.Start
                 lngOLE = Rng1.End
@@ -117,7 +117,7 @@ Module COMJSV8_SelTrans
                     bFlag = True
                 End If
                 Dim RngX As Microsoft.Office.Interop.Word.Range
-                Dim lngChar As Long
+                Dim lngStart As Long
                 ' Pieces go from last to first so that replacing one piece does not shift the
                 ' start of those still waiting. With two shapes, i=2 runs from shape 2's end to
                 ' the range end, i=1 lies between the shapes, and i=0 runs from the range start to
@@ -125,10 +125,10 @@ Module COMJSV8_SelTrans
                 For i = lngTCount To 0 Step -1
                     If bFlag Then
                         If i = 0 Then
-                            lngChar = Rng1.Start
+                            lngStart = Rng1.Start
                             hh = Rng1.InlineShapes.Item(i + 1).Range.Start
                         Else
-                            lngChar = Rng1.InlineShapes.Item(i).Range.End
+                            lngStart = Rng1.InlineShapes.Item(i).Range.End
                             If i < lngTCount Then
                                 hh = Rng1.InlineShapes.Item(i + 1).Range.Start
                             Else
@@ -136,7 +136,7 @@ Module COMJSV8_SelTrans
                             End If
                         End If
                         RngX = Rng1
-                        RngX.SetRange(lngChar, hh)
+                        RngX.SetRange(lngStart, hh)
                     Else
                         RngX = Rng1
                     End If

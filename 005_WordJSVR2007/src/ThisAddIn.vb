@@ -108,12 +108,12 @@ Partial Public Class ThisAddIn
 
         ''外部起動のオプション
         Try
-            Dim v1 As String
-            Dim v2 As String
-            v1 = System.Environment.GetCommandLineArgs(2)
-            v2 = System.Environment.GetCommandLineArgs(3)
-            If v1 = "JSALLTRANS" Then
-                If v2 = "OK" Then
+            Dim strCommand As String
+            Dim strConfirm As String
+            strCommand = System.Environment.GetCommandLineArgs(2)
+            strConfirm = System.Environment.GetCommandLineArgs(3)
+            If strCommand = "JSALLTRANS" Then
+                If strConfirm = "OK" Then
                     JSWordClipTrans(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 0, 1)
                 End If
             End If
