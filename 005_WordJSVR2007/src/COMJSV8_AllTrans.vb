@@ -406,7 +406,7 @@ ExitMain:
                 If imgLoop = 0 Then
                     wksTopPos = MyParagraph.Range.Start
 
-                    wksHeight = CType(MyParagraph.Range, Word.Range).InlineShapes.Item(imgLoop + 1).Range.Start
+                    wksHeight = MyParagraph.Range.InlineShapes.Item(imgLoop + 1).Range.Start
 
                 Else
                     wksTopPos = MyParagraph.Range.InlineShapes.Item(imgLoop).Range.End
@@ -721,9 +721,9 @@ ExitMain:
                                 ronri(1, 1) = 1
                                 ronri(1, 2) = 2
                                 ronri(1, 3) = 3
-                                ronri(2, 1) = CType(Wks_MyRange, Word.Range).Footnotes(FN_Index).Reference.Start
-                                ronri(2, 2) = CType(Wks_MyRange, Word.Range).Endnotes(EN_Index).Reference.Start
-                                ronri(2, 3) = CType(Wks_MyRange, Word.Range).Comments(FEC_Index).Reference.Start
+                                ronri(2, 1) = Wks_MyRange.Footnotes(FN_Index).Reference.Start
+                                ronri(2, 2) = Wks_MyRange.Endnotes(EN_Index).Reference.Start
+                                ronri(2, 3) = Wks_MyRange.Comments(FEC_Index).Reference.Start
                                 For nho = 1 To 2
                                     For mae = nho + 1 To 3
                                         If ronri(2, nho) > ronri(2, mae) Then
@@ -746,19 +746,19 @@ ExitMain:
                                         Call ATFECStartEnd(Wks_MyRange, i_TMP, FEC_Index, FEC_Count, 3)
                                 End Select
                             Case 2
-                                If CType(Wks_MyRange, Word.Range).Footnotes(FN_Index).Reference.Start < CType(Wks_MyRange, Word.Range).Endnotes(EN_Index).Reference.Start Then
+                                If Wks_MyRange.Footnotes(FN_Index).Reference.Start < Wks_MyRange.Endnotes(EN_Index).Reference.Start Then
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, FN_Index, FN_Count, 1)
                                 Else
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, EN_Index, EN_Count, 2)
                                 End If
                             Case 3
-                                If CType(Wks_MyRange, Word.Range).Footnotes(FN_Index).Reference.Start < CType(Wks_MyRange, Word.Range).Comments(FEC_Index).Reference.Start Then
+                                If Wks_MyRange.Footnotes(FN_Index).Reference.Start < Wks_MyRange.Comments(FEC_Index).Reference.Start Then
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, FN_Index, FN_Count, 1)
                                 Else
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, FEC_Index, FEC_Count, 3)
                                 End If
                             Case 4
-                                If CType(Wks_MyRange, Word.Range).Endnotes(EN_Index).Reference.Start < CType(Wks_MyRange, Word.Range).Comments(FEC_Index).Reference.Start Then
+                                If Wks_MyRange.Endnotes(EN_Index).Reference.Start < Wks_MyRange.Comments(FEC_Index).Reference.Start Then
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, EN_Index, EN_Count, 2)
                                 Else
                                     Call ATFECStartEnd(Wks_MyRange, i_TMP, FEC_Index, FEC_Count, 3)

@@ -47,10 +47,10 @@ Module COMJSV8_SelTrans
 
         Dim retWordStatus As Long
 
-        retWordStatus = JSWordKjdllState(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), "Set", "MutexTrans", 1000)
+        retWordStatus = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Set", "MutexTrans", 1000)
 
         ' Any result other than CODE_SUCCESS skips translation and JSWordClose.
-        retWordStatus = JSWordAppInitial(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 1, 1)
+        retWordStatus = JSWordAppInitial(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 1)
 
         If retWordStatus = CODE_SUCCESS Then
 
@@ -190,20 +190,20 @@ Module COMJSV8_SelTrans
                         If strSrcWordSelTemp = "" Then
                             GoTo PG_NEXT
                         End If
-                        retWordStatus = JSWordKjdllState(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), "Set", "ClipTransInvoke", 1)
+                        retWordStatus = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Set", "ClipTransInvoke", 1)
                         ' Copy precedes the engine call and replaces whatever the user had on the
                         ' clipboard.
                         RngX.Copy()
                         If regDataNew.bSelToClipboard Then
                             ' A negative result stops the run; zero or positive counts as
                             ' translated.
-                            If JSWordClipTransClip(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 0, 1) < 0 Then
+                            If JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 0, 1) < 0 Then
                                 GoTo PG_END2
                             End If
                             bDisplayCompleteFlag = True
 
                         Else
-                            hh = JSWordClipTransClip(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 0, 1)
+                            hh = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 0, 1)
                             ' Only a positive result brings text back from the clipboard. Zero or
                             ' negative marks the piece italic and stops the run, keeping pieces
                             ' already replaced.
@@ -271,7 +271,7 @@ PG_END2:
 PG_END:
 
         ' Every path ends here, including no document and a failed JSWordAppInitial.
-        retWordStatus = JSWordKjdllState(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), "Get", "MutexTrans", 0)
+        retWordStatus = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Get", "MutexTrans", 0)
 
     End Sub
 

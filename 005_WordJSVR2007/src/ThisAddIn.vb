@@ -114,7 +114,7 @@ Partial Public Class ThisAddIn
             strConfirm = System.Environment.GetCommandLineArgs(3)
             If strCommand = "JSALLTRANS" Then
                 If strConfirm = "OK" Then
-                    JSWordClipTrans(CInt(w_hWnd), L_Select(regDataNew.nCJJC_Sel), 0, 1)
+                    JSWordClipTrans(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 0, 1)
                 End If
             End If
         Catch
