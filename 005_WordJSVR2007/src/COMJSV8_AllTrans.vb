@@ -18,7 +18,6 @@ Module COMJSV8_AllTrans
     Public bBatch As Boolean
     Private NowPostion As Long
     Private Go_Or_Stop As String
-    Dim Response As Long
     '----- 2008.07.18 add start 複数回でBook_JCtlごとファイル作成-----
     Dim strGenbunFullName, nEncode As Object
     Dim strSaveName As String
@@ -44,24 +43,17 @@ Module COMJSV8_AllTrans
         ' Form宣言
         '----------------------------------------------
         Dim AssertDlg As COMJSV8_AssertDialog = New COMJSV8_AssertDialog
-        Dim Ssh_Rtn_Uni_SW As Boolean
-        Dim startPos As Object
         Dim TransKeikaDlg As COMJSV8_TransKeikaDlg
         TransKeikaDlg = New COMJSV8_TransKeikaDlg
         Dim CompDlg As COMJSV8_CompleteDialog
         CompDlg = New COMJSV8_CompleteDialog
         Dim i As Long
-        Dim MsgStr As String
-        Dim ErrRep As Integer
-        Dim RefPLos As String
         Dim wksAllPara As Long
         Dim wksAllTable As Long
         Dim wksAllShape As Long
 
         '-----------
         Dim intRet As Long
-        Dim i_TMP As Long
-        Dim FNoStr As String
         Dim wks_ShowAllSw As Boolean
         Dim wks_ShowFieldCode As Boolean
         Dim wks_REPLACE_SW As Boolean
@@ -69,7 +61,6 @@ Module COMJSV8_AllTrans
 
         '-------20080131T---------start
         Dim regctlSw As Boolean
-        Dim regctlString As String
         '-------20080131T---------end
         '======================================================================
         Try
@@ -338,27 +329,14 @@ ExitMain:
         ' Translates one paragraph in place, piece by piece. Pieces that are blank, control-only
         ' or all-ASCII are left untouched. Returns False when the engine fails or any Word call
         ' raises; every caller then stops.
-        Dim wks_Return As Boolean
-        Dim strRepText As String
-        Dim ParaCount As Long
         Dim bDownAllow As Boolean
-        Dim MyTextLen As Long
-        Dim MyLoopOfs As Integer
         Dim wks_Start As Long
         Dim wks_End As Long
-        Dim ZenHankakuCnt As Long
-        Dim j As Integer
         Dim z As Long
-        Dim FxSw As Boolean
         Dim i_TMP As Long
         Dim FNoStr As String
-        Dim intPositionNoStr As String
         Dim MaisuuCount As Long
-        Dim MaisuuSw As Boolean
         Dim nMaisuu As Integer
-        Dim Feed_Newpage_Count As Long
-        Dim nHaniOfs As Long
-        Dim pos_feedCount As Long
         Dim nho As Integer
         Dim mae As Integer
         Dim aida As Integer
@@ -380,7 +358,6 @@ ExitMain:
 
         Dim strTextProc As String
         Dim StartStr As Long
-        Dim EndStr As Long
         Dim fecPos As Long
         Dim wkRange As Word.Range
 
@@ -388,11 +365,9 @@ ExitMain:
 
         ' Copy and Paste
         Dim Wks_MyRange As Word.Range
-        Dim loopMaxRcnt As Integer
         Dim wksTopPos As Long
         Dim wksHeight As Long
         Dim wksWidth As Long
-        Dim rCnt As Long
         Dim wks_Length As Long
         ' With imgFlag set, the paragraph is split at its inline shapes and each piece between
         ' shapes is handled on its own. imgLoop 0 runs from the paragraph start to the first
@@ -457,7 +432,6 @@ ExitMain:
             ' 段落ポジョン設定 header文字タイプした時のエラー修正
             ' From Start
             Dim startNo As Long
-            Dim endNo As Long
             Dim k As Long
             startNo = 0
             ' Leading control characters are counted so the range can start after them. Chr(2),
@@ -933,7 +907,6 @@ Err_Exec:
         ' space; such text is not sent for translation. An empty string returns True. When the
         ' first character of L_Select(...) is "1", it always returns False, so all text is
         ' translated.
-        Dim i_aa As Integer
         Dim j As Integer
         Dim strTemp As String
         Dim AsciiOnlySw As Boolean
@@ -1056,7 +1029,6 @@ Err_Exec:
         ' vbCrLf & "b" becomes "a" & " " & Chr(11) & "b". Returns "" on error.
         Dim i As Long
         Dim wksBuf As String
-        Dim bufCR As String
         Dim bufChr As Long
 
         Dim WksBack As String
@@ -1075,7 +1047,6 @@ Err_Exec:
         If bDownAllow = True Then
             ' CRコードをVTコードに変更
             bufChr = 10
-            bufCR = Chr(10)
             For i = 1 To Len(wksBuf)
                 If Asc(Mid$(wksBuf, i, 1)) = bufChr Then
                     Mid$(wksBuf, i, 1) = Chr(11)
@@ -1100,11 +1071,8 @@ Err_Exec:
     Function LE_ControlCut(ByVal PstrText As String) As String
         On Error GoTo LE_ControlCut_Err
         Dim ChrSpaceSuu As Long
-        Dim PstrTextLen As Long
 
-        Dim MIWI As Long
         Dim I As Long
-        Dim J As Long
 
         ChrSpaceSuu = 0
         For I = Len(PstrText) To 1 Step -1
@@ -1120,7 +1088,6 @@ Err_Exec:
             LE_ControlCut = PstrText
         End If
         Exit Function
-LE_ControlCutMigi_Err:
 LE_ControlCut_Err:
         LE_ControlCut = PstrText
     End Function
@@ -1253,7 +1220,6 @@ Err_Exec:
     Private Function CreateFileNameEx(ByVal strPath As String, ByVal strName As String, ByRef strExtName As String) As String
         Dim i As Long
         Dim f As Long
-        Dim wkStr As String
         Dim wkTemp As String
         wkTemp = ""
         On Error GoTo CreateFileNameEx_Err
@@ -1387,7 +1353,6 @@ Err_Exec:
         ' checked once per table, not per cell. Cancel or a failed paragraph returns False.
         On Error GoTo ErrorExit
 
-        Dim i As Long
         Dim W_Paras As Long
         Dim W_CellParas As Long
         Dim twi As Long
