@@ -334,7 +334,7 @@ ExitMain:
         Dim wks_End As Long
         Dim z As Long
         Dim i_TMP As Long
-        Dim FNoStr As String
+        Dim strChar As String
         Dim MaisuuCount As Long
         Dim nMaisuu As Integer
         Dim nho As Integer
@@ -431,26 +431,26 @@ ExitMain:
             End If
             ' 段落ポジョン設定 header文字タイプした時のエラー修正
             ' From Start
-            Dim startNo As Long
+            Dim nCharCount As Long
             Dim k As Long
-            startNo = 0
+            nCharCount = 0
             ' Leading control characters are counted so the range can start after them. Chr(2),
             ' the note reference mark, and Chr(7), the end-of-cell mark, stop the count, so they
             ' stay inside the range.
             For k = 1 To Len(strTextProc)
                 If (Mid(strTextProc, k, 1) >= Chr(0) And Mid(strTextProc, k, 1) < Space(1)) And Not Mid(strTextProc, k, 1) = Chr(2) And Not Mid(strTextProc, k, 1) = Chr(7) Then
-                    startNo = k
+                    nCharCount = k
                 Else
                     Exit For
                 End If
             Next
             ' From End
             Wks_MyRange.TextRetrievalMode.IncludeHiddenText = True
-            If startNo > 0 Then
-                Wks_MyRange.MoveStart(Unit:=Word.WdUnits.wdCharacter, Count:=startNo)
+            If nCharCount > 0 Then
+                Wks_MyRange.MoveStart(Unit:=Word.WdUnits.wdCharacter, Count:=nCharCount)
             End If
 
-            startNo = 0
+            nCharCount = 0
             ' スタート処理を行わないものはここで設定
             bDownAllow = True
             ' Trailing control characters other than LF are counted for trimming. Outside tables,
@@ -461,7 +461,7 @@ ExitMain:
             For k = Len(Wks_MyRange.Text) To 1 Step -1
                 If (Mid(Wks_MyRange.Text, k, 1) >= Chr(0) And Mid(Wks_MyRange.Text, k, 1) < Space(1)) And Not Mid(Wks_MyRange.Text, k, 1) = Chr(2) And Not Mid(Wks_MyRange.Text, k, 1) = Chr(7) Then
                     If Asc(Mid(Wks_MyRange.Text, k, 1)) <> 10 Then
-                        startNo += 1
+                        nCharCount += 1
                     End If
                 Else
                     If IsTable = False Then
@@ -473,15 +473,15 @@ ExitMain:
                     End If
                     If Asc(Mid(Wks_MyRange.Text, k, 1)) = 7 Then ' header cellは一つですよ。修正
                         ' For ... Stepのところ 
-                        startNo += 1
+                        nCharCount += 1
                     End If
 
                     Exit For
                 End If
             Next
 
-            If startNo > 0 Then
-                Wks_MyRange.MoveEnd(Unit:=Word.WdUnits.wdCharacter, Count:=-startNo)
+            If nCharCount > 0 Then
+                Wks_MyRange.MoveEnd(Unit:=Word.WdUnits.wdCharacter, Count:=-nCharCount)
             End If
             Wks_MyRange.TextRetrievalMode.IncludeHiddenText = False
             ' 変更10月１７日
@@ -524,12 +524,12 @@ ExitMain:
                 Handan = False
                 wks_Length = Len(Wks_MyRange.Text)
                 For nMaisuu = 1 To wks_Length
-                    FNoStr = Mid(Wks_MyRange.Text, nMaisuu, 1)
-                    If (FNoStr >= Chr(0)) And (FNoStr < Space(1)) Then
+                    strChar = Mid(Wks_MyRange.Text, nMaisuu, 1)
+                    If (strChar >= Chr(0)) And (strChar < Space(1)) Then
                         ' コントロールコードのみで構成されている場合の考慮。
-                    ElseIf FNoStr = ChrW(&H3000) Then
+                    ElseIf strChar = ChrW(&H3000) Then
                         ' 全角スペース
-                    ElseIf FNoStr = ChrW(&H20) Then
+                    ElseIf strChar = ChrW(&H20) Then
                         ' 半角スペース
                     Else
                         Handan = True
@@ -618,12 +618,12 @@ ExitMain:
                     Handan = False
                     wks_Length = Len(Wks_MyRange.Text)
                     For nMaisuu = 1 To wks_Length
-                        FNoStr = Mid(Wks_MyRange.Text, nMaisuu, 1)
-                        If (FNoStr >= Chr(0)) And (FNoStr < Space(1)) Then
+                        strChar = Mid(Wks_MyRange.Text, nMaisuu, 1)
+                        If (strChar >= Chr(0)) And (strChar < Space(1)) Then
                             ' コントロールコードのみで構成されている場合の考慮。
-                        ElseIf FNoStr = ChrW(&H3000) Then
+                        ElseIf strChar = ChrW(&H3000) Then
                             ' 全角スペース
-                        ElseIf FNoStr = ChrW(&H20) Then
+                        ElseIf strChar = ChrW(&H20) Then
                             ' 半角スペース
                         Else
                             Handan = True
@@ -1353,7 +1353,7 @@ Err_Exec:
         ' checked once per table, not per cell. Cancel or a failed paragraph returns False.
         On Error GoTo ErrorExit
 
-        Dim W_Paras As Long
+        Dim W_Tables As Long
         Dim W_CellParas As Long
         Dim twi As Long
         Dim WCell As Word.Cell
@@ -1367,22 +1367,22 @@ Err_Exec:
         Dim wksParaCnt As Integer
 
         ' テーブルの総数を取得
-        W_Paras = TTObj.Tables.Count
+        W_Tables = TTObj.Tables.Count
 
         ' テーブルが存在する場合
-        If W_Paras >= 1 Then
+        If W_Tables >= 1 Then
             Dim wksAllparaCount As Long
             wksAllparaCount = 0
             wksAllPara = 0 '< 2008.07.18 add >
             ' This first pass only totals the paragraphs in all cells.
-            For twi = 1 To W_Paras
+            For twi = 1 To W_Tables
                 wksTable = TTObj.Tables(twi)
                 For Each WCell In wksTable.Range.Cells
                     wksCell = WCell
                     wksAllparaCount = wksAllparaCount + wksCell.Range.Paragraphs.Count
                 Next
             Next
-            For twi = 1 To W_Paras
+            For twi = 1 To W_Tables
                 NowPostion = NowPostion + 1
                 If bBatch = False Then
                     Application.DoEvents()

@@ -30,7 +30,7 @@ Module COMJSV8_SelTrans
         Dim j As Long
         Dim k As Integer
 
-        Dim bFlag As Boolean
+        Dim imgFlag As Boolean
         Dim lngTCount As Long
 
         frmTransLog = New COMJSV8_TransKeikaDlg
@@ -110,11 +110,11 @@ Module COMJSV8_SelTrans
                 lngOLE = Rng1.End
 
                 lngTCount = Rng1.InlineShapes.Count '図表の個数
-                bFlag = False
+                imgFlag = False
                 ' In replace mode the text is split around inline shapes so that writing the
                 ' result does not overwrite them.
                 If lngTCount >= 1 And Not regDataNew.bSelToClipboard Then
-                    bFlag = True
+                    imgFlag = True
                 End If
                 Dim RngX As Microsoft.Office.Interop.Word.Range
                 Dim lngStart As Long
@@ -123,7 +123,7 @@ Module COMJSV8_SelTrans
                 ' the range end, i=1 lies between the shapes, and i=0 runs from the range start to
                 ' shape 1's start.
                 For i = lngTCount To 0 Step -1
-                    If bFlag Then
+                    If imgFlag Then
                         If i = 0 Then
                             lngStart = Rng1.Start
                             hh = Rng1.InlineShapes.Item(i + 1).Range.Start
