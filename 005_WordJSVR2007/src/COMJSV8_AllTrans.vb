@@ -1029,16 +1029,13 @@ Err_Exec:
         ' vbCrLf & "b" becomes "a" & " " & Chr(11) & "b". Returns "" on error.
         Dim i As Long
         Dim wksBuf As String
-        Dim bufChr As Long
 
-        Dim WksBack As String
 
         On Error GoTo Err_Exec
 
         ATResTextEdit = ""
-        WksBack = My.Computer.Clipboard.GetText()
+        wksBuf = My.Computer.Clipboard.GetText()
         My.Computer.Clipboard.Clear()
-        wksBuf = WksBack
 
         '***** Add Start 2008.09.19 *****
         wksBuf = LE_ControlCut(wksBuf)
@@ -1046,9 +1043,8 @@ Err_Exec:
 
         If bDownAllow = True Then
             ' CRコードをVTコードに変更
-            bufChr = 10
             For i = 1 To Len(wksBuf)
-                If Asc(Mid$(wksBuf, i, 1)) = bufChr Then
+                If Asc(Mid$(wksBuf, i, 1)) = 10 Then
                     Mid$(wksBuf, i, 1) = Chr(11)
                 End If
                 If Asc(Mid$(wksBuf, i, 1)) = 13 Then
