@@ -87,7 +87,7 @@ Module COMJSV8_TransPPBook
             iProgressEnd = oPPoint.ActivePresentation.Slides.Count
             ' The wParam value 1 carries the total slide count and 2 (below) the current slide
             ' index.
-            ret = PostMessage(w_hWnd, 1054, 1, iProgressEnd)
+            ret = PostMessage(w_hWnd, WM_USER + 30, OFF_MESS_PROGRESS_MAX, iProgressEnd)
         End If
         ' From here on, any error, a failed translation call or a cancel inside a table jumps to
         ' TransBook_err. That path saves and reports 0, so the work already done on earlier shapes
@@ -104,9 +104,9 @@ Module COMJSV8_TransPPBook
             Else
                 ' Polled once per slide. A value of "STOP" ends the batch run before the next
                 ' slide, and the end path still saves.
-                okFlag = JL4RegReadString("FileTransGoSetting", valStr, -&H7FFFFFFF, "Software\Quatevel\ExciteOffice")
+                okFlag = JL4RegReadString("FileTransGoSetting", valStr, HKEY_CURRENT_USER, "Software\Quatevel\ExciteOffice")
                 If valStr = "STOP" Then Exit For
-                ret = PostMessage(w_hWnd, 1054, 2, sr)
+                ret = PostMessage(w_hWnd, WM_USER + 30, OFF_MESS_PROGRESS_POS, sr)
             End If
             'Slide
             With oPPoint.ActivePresentation.Slides.Item(sr)

@@ -97,24 +97,23 @@ Module COMJSV8_TransPPSheet
                 If objfrm2.bSelTransFlag Then
                     GoTo GSOuter
                 End If
-                ' Type 7 and 10 are embedded and linked OLE objects. They are never touched.
-                If (.Shapes(i).Type = 7) Or (.Shapes(i).Type = 10) Then
+                If (.Shapes(i).Type = Office.MsoShapeType.msoEmbeddedOLEObject) Or (.Shapes(i).Type = Office.MsoShapeType.msoLinkedOLEObject) Then
                 Else
 
 
                     With .Shapes(i)
-                        ' Type 6 is a group. Each item is handled like a top-level shape, except
+                        ' Each item of a group is handled like a top-level shape, except
                         ' that tables inside a group get no handling.
-                        If .Type = 6 Then
+                        If .Type = Office.MsoShapeType.msoGroup Then
 
                             For Each cell In .GroupItems
-                                If (cell.Type = 7) Or (cell.Type = 10) Then
+                                If (cell.Type = Office.MsoShapeType.msoEmbeddedOLEObject) Or (cell.Type = Office.MsoShapeType.msoLinkedOLEObject) Then
                                 Else
 
-                                    ' Type 15 is word art. Its plain text is placed on the
+                                    ' WordArt: its plain text is placed on the
                                     ' clipboard for the engine, and the result is read back from
                                     ' the clipboard.
-                                    If cell.Type = 15 Then
+                                    If cell.Type = Office.MsoShapeType.msoTextEffect Then
 
                                         My.Computer.Clipboard.Clear()
                                         My.Computer.Clipboard.SetText(cell.TextEffect.Text)
@@ -354,7 +353,7 @@ Module COMJSV8_TransPPSheet
 
                         ' This handles a top-level word-art shape the same way as word art inside
                         ' a group.
-                        If .Type = 15 Then
+                        If .Type = Office.MsoShapeType.msoTextEffect Then
                             My.Computer.Clipboard.Clear()
                             My.Computer.Clipboard.SetText(.TextEffect.Text)
                             ret = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 4)

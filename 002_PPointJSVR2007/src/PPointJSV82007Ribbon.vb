@@ -649,7 +649,7 @@ ExitClose:
         End Select
 
         ' プレゼン翻訳準備完了をレジストリへ書き込む
-        JL4RegWriteString("TransPreParations", "GO", -2147483647, "Software\Quatevel\ExciteOffice\PowerPoint")
+        JL4RegWriteString("TransPreParations", "GO", HKEY_CURRENT_USER, "Software\Quatevel\ExciteOffice\PowerPoint")
 
         Dim nRemainTime As Integer
         nRemainTime = JSWordCallTransRemains()
