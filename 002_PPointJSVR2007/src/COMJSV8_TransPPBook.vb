@@ -163,7 +163,7 @@ Module COMJSV8_TransPPBook
                                                 ' most 200 paragraphs. Only the first character of
                                                 ' each paragraph is read, so mixed formatting within
                                                 ' a paragraph is not kept.
-                                                If j > 200 Then Exit For
+                                                If j > PARAGRAPHS_LINE_MAX Then Exit For
                                                 FT_Array(j).Emboss = sp.TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Emboss
                                                 FT_Array(j).Italic = sp.TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Italic
                                                 FT_Array(j).Shadow = sp.TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Shadow
@@ -264,14 +264,14 @@ ShapeWk:
                                             ' entry 200 is used. This loop runs only over the
                                             ' original paragraph count.
                                             For j = 1 To paragraphCount
-                                                If j <= 200 Then
+                                                If j <= PARAGRAPHS_LINE_MAX Then
                                                     If j > nParagraphLineCount Then
                                                         k = nParagraphLineCount
                                                     Else
                                                         k = j
                                                     End If
                                                 Else
-                                                    k = 200
+                                                    k = PARAGRAPHS_LINE_MAX
                                                 End If
                                                 sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Emboss = FT_Array(k).Emboss
                                                 sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Italic = FT_Array(k).Italic
@@ -294,9 +294,9 @@ ShapeWk:
                                                 ' 16, ... until it is back to 2 lines or has reached
                                                 ' 10.
                                                 Do Until lines >= sp.TextFrame.TextRange.Lines(-1, -1).Count
-                                                    If tim > 100 Then Exit Do
+                                                    If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
                                                     For j = 1 To paragraphCount
-                                                        If sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                        If sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                             sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size = sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                         End If
                                                     Next j
@@ -306,7 +306,7 @@ ShapeWk:
                                             ' Only the first 200 paragraphs have a saved width to
                                             ' compare against.
                                             For j = 1 To sp.TextFrame.TextRange.Paragraphs(-1, -1).Count
-                                                If j > 200 Then Exit For
+                                                If j > PARAGRAPHS_LINE_MAX Then Exit For
                                                 If sp.TextFrame.TextRange.Paragraphs(j, -1).BoundWidth > nParagraphLineWidth(j) Then
                                                     tim = 1
                                                     ' Then shrink each paragraph on its own until it is
@@ -315,8 +315,8 @@ ShapeWk:
                                                     ' cap is what ends the loop once the size has
                                                     ' stopped falling.
                                                     Do Until sp.TextFrame.TextRange.Paragraphs(j, -1).BoundWidth <= nParagraphLineWidth(j)
-                                                        If tim > 100 Then Exit Do
-                                                        If sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                        If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
+                                                        If sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                             sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size = sp.TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                         End If
                                                         tim = tim + 1
@@ -358,7 +358,7 @@ NextShape_0:
                                     paragraphCount = .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                     nParagraphLineCount = paragraphCount
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
-                                        If j > 200 Then Exit For
+                                        If j > PARAGRAPHS_LINE_MAX Then Exit For
                                         FT_Array(j).Emboss = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Emboss
                                         FT_Array(j).Italic = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Italic
                                         FT_Array(j).Shadow = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Shadow
@@ -423,14 +423,14 @@ Shape1Wk:
                                     ' the current paragraph count. Paragraphs added by translation
                                     ' also get formatting from the last saved entry.
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
-                                        If j <= 200 Then
+                                        If j <= PARAGRAPHS_LINE_MAX Then
                                             If j > nParagraphLineCount Then
                                                 k = nParagraphLineCount
                                             Else
                                                 k = j
                                             End If
                                         Else
-                                            k = 200
+                                            k = PARAGRAPHS_LINE_MAX
                                         End If
                                         .TextFrame.TextRange.Paragraphs(j, -1).Font.Emboss = FT_Array(k).Emboss
                                         .TextFrame.TextRange.Paragraphs(j, -1).Font.Italic = FT_Array(k).Italic
@@ -445,9 +445,9 @@ Shape1Wk:
                                     If lines < .TextFrame.TextRange.Lines(-1, -1).Count Then
                                         tim = 1
                                         Do Until lines >= .TextFrame.TextRange.Lines(-1, -1).Count
-                                            If tim > 100 Then Exit Do
+                                            If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
                                             For j = 1 To paragraphCount
-                                                If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                     .TextFrame.TextRange.Paragraphs(j, -1).Font.Size = .TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                 End If
                                             Next j
@@ -455,12 +455,12 @@ Shape1Wk:
                                         Loop
                                     End If
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
-                                        If j > 200 Then Exit For
+                                        If j > PARAGRAPHS_LINE_MAX Then Exit For
                                         If .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth > nParagraphLineWidth(j) Then
                                             tim = 1
                                             Do Until .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth <= nParagraphLineWidth(j)
-                                                If tim > 100 Then Exit Do
-                                                If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
+                                                If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                     .TextFrame.TextRange.Paragraphs(j, -1).Font.Size = .TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                 End If
                                                 tim = tim + 1
@@ -514,7 +514,7 @@ Shape1Wk:
                                                         paragraphCount = .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                                         nParagraphLineCount = paragraphCount
                                                         For j = 1 To paragraphCount
-                                                            If j > 200 Then Exit For
+                                                            If j > PARAGRAPHS_LINE_MAX Then Exit For
                                                             FT_Array(j).Emboss = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Emboss
                                                             FT_Array(j).Italic = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Italic
                                                             FT_Array(j).Shadow = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Shadow
@@ -578,14 +578,14 @@ Shape2Wk:
                                                             .TextFrame.TextRange.Font.NameFarEast = L_Select_Font(regDataNew.nCJJC_Sel, 1)
                                                         End If
                                                         For j = 1 To paragraphCount
-                                                            If j <= 200 Then
+                                                            If j <= PARAGRAPHS_LINE_MAX Then
                                                                 If j > nParagraphLineCount Then
                                                                     k = nParagraphLineCount
                                                                 Else
                                                                     k = j
                                                                 End If
                                                             Else
-                                                                k = 200
+                                                                k = PARAGRAPHS_LINE_MAX
                                                             End If
                                                             .TextFrame.TextRange.Paragraphs(j, -1).Font.Emboss = FT_Array(k).Emboss
                                                             .TextFrame.TextRange.Paragraphs(j, -1).Font.Italic = FT_Array(k).Italic
@@ -600,9 +600,9 @@ Shape2Wk:
                                                         If lines < .TextFrame.TextRange.Lines(-1, -1).Count Then
                                                             tim = 1
                                                             Do Until lines >= .TextFrame.TextRange.Lines(-1, -1).Count
-                                                                If tim > 100 Then Exit Do
+                                                                If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
                                                                 For j = 1 To paragraphCount
-                                                                    If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                                    If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                         .TextFrame.TextRange.Paragraphs(j, -1).Font.Size = .TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                                     End If
                                                                 Next j
@@ -610,12 +610,12 @@ Shape2Wk:
                                                             Loop
                                                         End If
                                                         For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
-                                                            If j > 200 Then Exit For
+                                                            If j > PARAGRAPHS_LINE_MAX Then Exit For
                                                             If .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth > nParagraphLineWidth(j) Then
                                                                 tim = 1
                                                                 Do Until .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth <= nParagraphLineWidth(j)
-                                                                    If tim > 100 Then Exit Do
-                                                                    If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > 10 Then
+                                                                    If tim > PF_SIZE_CHANGE_LOOP Then Exit Do
+                                                                    If .TextFrame.TextRange.Paragraphs(j, -1).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                         .TextFrame.TextRange.Paragraphs(j, -1).Font.Size = .TextFrame.TextRange.Paragraphs(j, -1).Font.Size - 1
                                                                     End If
                                                                     tim = tim + 1

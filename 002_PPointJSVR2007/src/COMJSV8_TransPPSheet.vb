@@ -150,7 +150,7 @@ Module COMJSV8_TransPPSheet
                                                     ' FT_Array and nParagraphLineWidth are filled for at
                                                     ' most 200 paragraphs. Later steps never read past
                                                     ' entry 200.
-                                                    If j > 200 Then
+                                                    If j > PARAGRAPHS_LINE_MAX Then
                                                         Exit For
                                                     Else
                                                         ' Only the first character of each paragraph is
@@ -278,14 +278,14 @@ Module COMJSV8_TransPPSheet
                                                     ' 200 they reuse entry 200. For example, with 3
                                                     ' paragraphs before and 5 after, paragraphs 4 and 5
                                                     ' get entry 3.
-                                                    If j <= 200 Then
+                                                    If j <= PARAGRAPHS_LINE_MAX Then
                                                         If j > nParagraphLineCount Then
                                                             k = nParagraphLineCount
                                                         Else
                                                             k = j
                                                         End If
                                                     Else
-                                                        k = 200
+                                                        k = PARAGRAPHS_LINE_MAX
                                                     End If
                                                     cell.TextFrame.TextRange.Paragraphs(j, ).Font.Emboss = FT_Array(k).Emboss
                                                     cell.TextFrame.TextRange.Paragraphs(j, ).Font.Italic = FT_Array(k).Italic
@@ -308,12 +308,12 @@ Module COMJSV8_TransPPSheet
                                                 If nLineBreakCount < cell.TextFrame.TextRange.Lines(, ).Count Then
                                                     l = 1
                                                     Do While nLineBreakCount < cell.TextFrame.TextRange.Lines(, ).Count
-                                                        If l > 100 Then
+                                                        If l > PF_SIZE_CHANGE_LOOP Then
                                                             Exit Do
                                                         End If
                                                         For j = nParagraphLineCount To 1 Step -1
 
-                                                            If cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size > 10 Then
+                                                            If cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                 cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size = cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size - 1
                                                             End If
                                                         Next j
@@ -322,7 +322,7 @@ Module COMJSV8_TransPPSheet
                                                 End If
                                                 '　　　　’2011_12_01
                                                 For j = 1 To cell.TextFrame.TextRange.Paragraphs(, ).Count
-                                                    If j > 200 Then
+                                                    If j > PARAGRAPHS_LINE_MAX Then
                                                         Exit For
                                                     End If
                                                     ' Each paragraph is also shrunk until it is no wider
@@ -332,11 +332,11 @@ Module COMJSV8_TransPPSheet
                                                     If cell.TextFrame.TextRange.Paragraphs(j, ).BoundWidth > nParagraphLineWidth(j) Then
                                                         l = 1
                                                         Do While cell.TextFrame.TextRange.Paragraphs(j, ).BoundWidth > nParagraphLineWidth(j)
-                                                            If l > 100 Then
+                                                            If l > PF_SIZE_CHANGE_LOOP Then
                                                                 Exit Do
                                                             End If
 
-                                                            If cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size > 10 Then
+                                                            If cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                 cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size = cell.TextFrame.TextRange.Paragraphs(j, ).Font.Size - 1
                                                             End If
                                                             l = l + 1
@@ -383,7 +383,7 @@ Module COMJSV8_TransPPSheet
                                     nParagraphLineCount = .TextFrame.TextRange.Paragraphs(, ).Count      '段落数を取得
                                     nTopLineCount = nParagraphLineCount
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                        If j > 200 Then
+                                        If j > PARAGRAPHS_LINE_MAX Then
                                             Exit For
                                         Else
                                             FT_Array(j).Emboss = .TextFrame.TextRange.Paragraphs(j, 1).Characters(1, ).Font.Emboss
@@ -476,14 +476,14 @@ Module COMJSV8_TransPPSheet
                                     '20101002
 
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                        If j <= 200 Then
+                                        If j <= PARAGRAPHS_LINE_MAX Then
                                             If j > nParagraphLineCount Then
                                                 k = nParagraphLineCount
                                             Else
                                                 k = j
                                             End If
                                         Else
-                                            k = 200
+                                            k = PARAGRAPHS_LINE_MAX
                                         End If
                                         .TextFrame.TextRange.Paragraphs(j, ).Font.Emboss = FT_Array(k).Emboss
                                         .TextFrame.TextRange.Paragraphs(j, ).Font.Italic = FT_Array(k).Italic
@@ -498,12 +498,12 @@ Module COMJSV8_TransPPSheet
                                     If nLineBreakCount < .TextFrame.TextRange.Lines(, ).Count Then
                                         l = 1
                                         Do While nLineBreakCount < .TextFrame.TextRange.Lines(, ).Count
-                                            If l > 100 Then
+                                            If l > PF_SIZE_CHANGE_LOOP Then
                                                 Exit Do
                                             End If
                                             For j = nParagraphLineCount To 1 Step -1
 
-                                                If .TextFrame.TextRange.Paragraphs(j, ).Font.Size > 10 Then
+                                                If .TextFrame.TextRange.Paragraphs(j, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                     .TextFrame.TextRange.Paragraphs(j, ).Font.Size = .TextFrame.TextRange.Paragraphs(j, ).Font.Size - 1
                                                 End If
                                             Next j
@@ -512,16 +512,16 @@ Module COMJSV8_TransPPSheet
                                     End If
                                     '　　　　’2011_12_01
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                        If j > 200 Then
+                                        If j > PARAGRAPHS_LINE_MAX Then
                                             Exit For
                                         End If
                                         If .TextFrame.TextRange.Paragraphs(j, ).BoundWidth > nParagraphLineWidth(j) Then
                                             l = 1
                                             Do While .TextFrame.TextRange.Paragraphs(j, ).BoundWidth > nParagraphLineWidth(j)
-                                                If l > 100 Then
+                                                If l > PF_SIZE_CHANGE_LOOP Then
                                                     Exit Do
                                                 End If
-                                                If .TextFrame.TextRange.Paragraphs(j, ).Font.Size > 10 Then
+                                                If .TextFrame.TextRange.Paragraphs(j, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                     .TextFrame.TextRange.Paragraphs(j, ).Font.Size = .TextFrame.TextRange.Paragraphs(j, ).Font.Size - 1
                                                 End If
                                                 l = l + 1
@@ -577,7 +577,7 @@ Module COMJSV8_TransPPSheet
                                                         nParagraphLineCount = .TextFrame.TextRange.Paragraphs(, ).Count      '段落数を取得
                                                         nTopLineCount = nParagraphLineCount
                                                         For l = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                                            If l > 200 Then
+                                                            If l > PARAGRAPHS_LINE_MAX Then
                                                                 Exit For
                                                             Else
                                                                 FT_Array(l).Emboss = .TextFrame.TextRange.Paragraphs(l, 1).Characters(1, ).Font.Emboss
@@ -674,14 +674,14 @@ Module COMJSV8_TransPPSheet
                                                         '20101002
 
                                                         For l = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                                            If l <= 200 Then
+                                                            If l <= PARAGRAPHS_LINE_MAX Then
                                                                 If l > nParagraphLineCount Then
                                                                     m = nParagraphLineCount
                                                                 Else
                                                                     m = l
                                                                 End If
                                                             Else
-                                                                m = 200
+                                                                m = PARAGRAPHS_LINE_MAX
                                                             End If
                                                             .TextFrame.TextRange.Paragraphs(l, ).Font.Emboss = FT_Array(m).Emboss
                                                             .TextFrame.TextRange.Paragraphs(l, ).Font.Italic = FT_Array(m).Italic
@@ -696,12 +696,12 @@ Module COMJSV8_TransPPSheet
                                                         If nLineBreakCount < .TextFrame.TextRange.Lines(, ).Count Then
                                                             m = 1
                                                             Do While nLineBreakCount < .TextFrame.TextRange.Lines(, ).Count
-                                                                If m > 100 Then
+                                                                If m > PF_SIZE_CHANGE_LOOP Then
                                                                     Exit Do
                                                                 End If
                                                                 For l = nParagraphLineCount To 1 Step -1
 
-                                                                    If .TextFrame.TextRange.Paragraphs(l, ).Font.Size > 10 Then
+                                                                    If .TextFrame.TextRange.Paragraphs(l, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                         .TextFrame.TextRange.Paragraphs(l, ).Font.Size = .TextFrame.TextRange.Paragraphs(l, ).Font.Size - 1
                                                                     End If
                                                                 Next l
@@ -710,16 +710,16 @@ Module COMJSV8_TransPPSheet
                                                         End If
                                                         '　　　　　　’2011_12_01
                                                         For l = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
-                                                            If l > 200 Then
+                                                            If l > PARAGRAPHS_LINE_MAX Then
                                                                 Exit For
                                                             End If
                                                             If .TextFrame.TextRange.Paragraphs(l, ).BoundWidth > nParagraphLineWidth(l) Then
                                                                 m = 1
                                                                 Do While .TextFrame.TextRange.Paragraphs(l, ).BoundWidth > nParagraphLineWidth(l)
-                                                                    If m > 100 Then
+                                                                    If m > PF_SIZE_CHANGE_LOOP Then
                                                                         Exit Do
                                                                     End If
-                                                                    If .TextFrame.TextRange.Paragraphs(l, ).Font.Size > 10 Then
+                                                                    If .TextFrame.TextRange.Paragraphs(l, ).Font.Size > PARAGRAPHS_FONT_MIN Then
                                                                         .TextFrame.TextRange.Paragraphs(l, ).Font.Size = .TextFrame.TextRange.Paragraphs(l, ).Font.Size - 1
                                                                     End If
                                                                     m = m + 1
