@@ -20,7 +20,7 @@ Module COMJSV8_TransPPSheet
     ''' </summary>
     Public Function TransSheet() As Long
 
-        Dim objfrm2 As New COMJSV8_TransKeikaDlg
+        Dim objKeikaDlg As New COMJSV8_TransKeikaDlg
         Dim objAssertDialog As New COMJSV8_AssertDialog        'アドイン終了アサートダイアログ表示用
         Dim ret As Long
         Dim i As Integer
@@ -32,7 +32,6 @@ Module COMJSV8_TransPPSheet
         Dim w As Integer
         Dim nLineBreakCount As Integer
         Dim nParagraphLineCount As Integer
-        Dim nTopLineCount As Integer
         Dim nChar As Integer
         Dim nChar2 As Integer
         Dim bLangIDCheck As Boolean
@@ -81,8 +80,8 @@ Module COMJSV8_TransPPSheet
 
         ' The flag is cleared before the dialog is shown, so a cancel from an earlier run cannot
         ' stop this one.
-        objfrm2.bSelTransFlag = False
-        objfrm2.Show()
+        objKeikaDlg.bSelTransFlag = False
+        objKeikaDlg.Show()
 
         ' From here on, any run-time error jumps to GSerror. That path falls into the normal
         ' finish, so it returns 0 and saves the copy as well.
@@ -94,7 +93,7 @@ Module COMJSV8_TransPPSheet
                 ' DoEvents lets the progress dialog process its own input. Cancelling there sets
                 ' bSelTransFlag, which is checked before each shape.
                 System.Windows.Forms.Application.DoEvents()
-                If objfrm2.bSelTransFlag Then
+                If objKeikaDlg.bSelTransFlag Then
                     GoTo GSOuter
                 End If
                 If (.Shapes(i).Type = Office.MsoShapeType.msoEmbeddedOLEObject) Or (.Shapes(i).Type = Office.MsoShapeType.msoLinkedOLEObject) Then
@@ -119,13 +118,13 @@ Module COMJSV8_TransPPSheet
                                         My.Computer.Clipboard.SetText(cell.TextEffect.Text)
                                         ret = JSWordClipTransClip(w_hWnd, L_Select(regDataNew.nCJJC_Sel), 1, 4)    '20091201 add
                                         ' Only a result above zero counts as success. Any other
-                                        ' value stops the run at qq, without saving the copy.
+                                        ' value stops the run at TransFailed, without saving the copy.
                                         If ret > 0 Then
                                             cell.TextEffect.Text = My.Computer.Clipboard.GetText
                                             My.Computer.Clipboard.Clear()
                                             cell.TextEffect.FontName = L_Select_Font(regDataNew.nCJJC_Sel, 1)
                                         Else
-                                            GoTo qq
+                                            GoTo TransFailed
                                         End If
                                     ElseIf cell.HasTextFrame Then
                                         If cell.TextFrame.HasText Then
@@ -145,7 +144,6 @@ Module COMJSV8_TransPPSheet
                                                 '20101002 チェック
                                                 nLineBreakCount = cell.TextFrame.TextRange.Lines(, ).Count          '行頭数１を取得
                                                 nParagraphLineCount = cell.TextFrame.TextRange.Paragraphs(, ).Count      '段落数を取得
-                                                nTopLineCount = nParagraphLineCount
                                                 For j = 1 To cell.TextFrame.TextRange.Paragraphs(, ).Count
                                                     ' FT_Array and nParagraphLineWidth are filled for at
                                                     ' most 200 paragraphs. Later steps never read past
@@ -226,7 +224,7 @@ Module COMJSV8_TransPPSheet
                                                                     cell.TextFrame.TextRange.Paragraphs(j, ).Lines(l, ).Characters(1, nChar).Paste()
                                                                     My.Computer.Clipboard.Clear()
                                                                 Else
-                                                                    GoTo qq                                         '20101002 ex
+                                                                    GoTo TransFailed                                '20101002 ex
                                                                 End If
                                                                 'Edit end   for 20100323 tukaizen1 update
                                                             Else
@@ -251,7 +249,7 @@ Module COMJSV8_TransPPSheet
                                                         cell.TextFrame.TextRange.Text = My.Computer.Clipboard.GetText
                                                         My.Computer.Clipboard.Clear()
                                                     Else
-                                                        GoTo qq                                         '20101002 ex
+                                                        GoTo TransFailed                                '20101002 ex
                                                     End If
                                                     'Edit end   for 20100323 E3
                                                 End If
@@ -362,7 +360,7 @@ Module COMJSV8_TransPPSheet
                                 My.Computer.Clipboard.Clear()
                                 .TextEffect.FontName = L_Select_Font(regDataNew.nCJJC_Sel, 1)
                             Else
-                                GoTo qq
+                                GoTo TransFailed
                             End If
                         ' This handles a top-level text frame with the same steps as a grouped
                         ' text frame above.
@@ -381,7 +379,6 @@ Module COMJSV8_TransPPSheet
                                     '       ################################################20101002
                                     nLineBreakCount = .TextFrame.TextRange.Lines(, ).Count          '行頭数１を取得
                                     nParagraphLineCount = .TextFrame.TextRange.Paragraphs(, ).Count      '段落数を取得
-                                    nTopLineCount = nParagraphLineCount
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
                                         If j > PARAGRAPHS_LINE_MAX Then
                                             Exit For
@@ -438,7 +435,7 @@ Module COMJSV8_TransPPSheet
                                                         .TextFrame.TextRange.Paragraphs(j, ).Lines(l, ).Characters(1, nChar).Paste()
                                                         My.Computer.Clipboard.Clear()
                                                     Else
-                                                        GoTo qq                                         '20101002 ex
+                                                        GoTo TransFailed                                '20101002 ex
                                                     End If
                                                     'Edit end   for 20100323 tukaizen1 update
                                                 Else
@@ -460,7 +457,7 @@ Module COMJSV8_TransPPSheet
                                             .TextFrame.TextRange.Text = My.Computer.Clipboard.GetText
                                             My.Computer.Clipboard.Clear()
                                         Else
-                                            GoTo qq                                         '20101002 ex
+                                            GoTo TransFailed                                '20101002 ex
                                         End If
                                         'Edit end   for 20100323 E3
                                     End If
@@ -536,7 +533,7 @@ Module COMJSV8_TransPPSheet
                             For w = 1 To .Table.Columns.Count
                                 For r = 1 To .Table.Rows.Count
                                     System.Windows.Forms.Application.DoEvents()
-                                    If objfrm2.bSelTransFlag Then
+                                    If objKeikaDlg.bSelTransFlag Then
                                         GoTo GSOuter
                                     End If
                                     With .Table.Cell(r, w).Shape
@@ -575,7 +572,6 @@ Module COMJSV8_TransPPSheet
                                                         '20101002
                                                         nLineBreakCount = .TextFrame.TextRange.Lines(, ).Count          '行頭数１を取得
                                                         nParagraphLineCount = .TextFrame.TextRange.Paragraphs(, ).Count      '段落数を取得
-                                                        nTopLineCount = nParagraphLineCount
                                                         For l = 1 To .TextFrame.TextRange.Paragraphs(, ).Count
                                                             If l > PARAGRAPHS_LINE_MAX Then
                                                                 Exit For
@@ -632,7 +628,7 @@ Module COMJSV8_TransPPSheet
                                                                             .TextFrame.TextRange.Paragraphs(l, ).Lines(m, ).Characters(1, nChar).Paste()
                                                                             My.Computer.Clipboard.Clear()
                                                                         Else
-                                                                            GoTo qq                                         '20101002 ex
+                                                                            GoTo TransFailed                                '20101002 ex
                                                                         End If
                                                                         'Edit end   for 20100323 tukaizen1 update
                                                                     Else
@@ -658,7 +654,7 @@ Module COMJSV8_TransPPSheet
                                                                 .TextFrame.TextRange.Paste()
                                                                 My.Computer.Clipboard.Clear()
                                                             Else
-                                                                GoTo qq                                         '20101002 ex
+                                                                GoTo TransFailed                                '20101002 ex
                                                             End If
                                                             'Edit end   for 20100323 E3
                                                         End If
@@ -746,7 +742,7 @@ GSOuter:
         '////////////////////////////////////ature0020
         ret2 = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Get", "MutexTrans", 0)
         '////////////////////////////////////end0020
-        objfrm2.Atoshimatu()
+        objKeikaDlg.Atoshimatu()
         If regDataNew.bCreateSheet Then
             ' CopyPaste opened the copy in its own window, so the active presentation saved here
             ' is that copy.
@@ -755,13 +751,13 @@ GSOuter:
         Return 0
 ' The engine reported failure, or the copy or the warning stopped the run. The same cleanup runs
 ' as at the finish, but nothing is saved and -1 is returned.
-qq:     '20101002 ex
+TransFailed: '20101002 ex
 ender:
         ret = JSWordClose(L_Select(regDataNew.nCJJC_Sel))       '/////////////////////////////////////////////////////20090804 add
         '////////////////////////////////////ature0020
         ret2 = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Get", "MutexTrans", 0)
         '////////////////////////////////////end0020
-        objfrm2.Atoshimatu()
+        objKeikaDlg.Atoshimatu()
         Return -1
     End Function
 
