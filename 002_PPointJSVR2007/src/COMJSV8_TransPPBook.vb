@@ -19,7 +19,7 @@ Module COMJSV8_TransPPBook
         ' objects are never touched. Returns -1 when setup fails or the user cancels before the
         ' run, and 0 once the slide loop has been entered.
         Dim dlgAssert As New COMJSV8_AssertDialog
-        Dim moji As Boolean
+        Dim bLangIDCheck As Boolean
         Dim okFlag As Boolean
         Dim valStr As String
         Dim sr As Integer
@@ -33,14 +33,14 @@ Module COMJSV8_TransPPBook
         Dim colIndex As Integer
         Dim paragraphCount As Integer
         Dim posEnd As Integer
-        Dim lin As Boolean
-        Dim lin_1 As Boolean
+        Dim bLineBreak As Boolean
+        Dim bBlankText As Boolean
         Dim nParagraphLineCount As Integer
         Dim lines As Integer
         Dim tim As Integer
         Dim ret2 As Long
         Dim sp As PowerPoint.Shape
-        Dim s As String
+        Dim strSaveFullName As String
         ' Errors in the two setup calls are ignored. Failure of the second is detected only from
         ' its nonzero return.
         On Error Resume Next
@@ -59,11 +59,11 @@ Module COMJSV8_TransPPBook
         On Error GoTo TransBookErr
         valStr = ""
         If bBatch = False Then
-            s = ""
+            strSaveFullName = ""
             If regDataNew.bCreateBook = True Then
                 ' Copy mode: the original stays as it is and work moves to the new file opened by
                 ' CopyPasteAll.
-                If CopyPasteAll(s) = False Then
+                If CopyPasteAll(strSaveFullName) = False Then
                     GoTo TransBookErr
                 End If
             ElseIf regDataNew.bDisplayAlert = True Then
@@ -141,7 +141,7 @@ Module COMJSV8_TransPPBook
                                     GoTo NextShape_0
                                 ElseIf sp.HasTextFrame Then
                                     If sp.TextFrame.HasText Then
-                                        lin_1 = True
+                                        bBlankText = True
                                         ' A frame counts as blank when every character has a code
                                         ' from 0 to 32 (control characters and space). Blank
                                         ' frames are not sent for translation. The scan always
@@ -149,10 +149,10 @@ Module COMJSV8_TransPPBook
                                         For j = 1 To sp.TextFrame.TextRange.Length            '文字領域が全てスペース？
                                             If Asc(sp.TextFrame.TextRange.Characters(j, 1).Text) >= 0 And Asc(sp.TextFrame.TextRange.Characters(j, 1).Text) <= 32 Then
                                             Else
-                                                lin_1 = False
+                                                bBlankText = False
                                             End If
                                         Next j
-                                        If lin_1 = False Then                '文字領域がスペースでない？
+                                        If bBlankText = False Then                '文字領域がスペースでない？
                                             ' The line count before translation is the target the
                                             ' shrink loop below works back towards.
                                             lines = sp.TextFrame.TextRange.Lines(-1, -1).Count
@@ -174,7 +174,7 @@ Module COMJSV8_TransPPBook
                                                 FT_Array(j).Color = sp.TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Color.RGB
                                                 nParagraphLineWidth(j) = sp.TextFrame.TextRange.Paragraphs(j, -1).BoundWidth
                                             Next j
-                                            lin = False
+                                            bLineBreak = False
                                             For j = 1 To sp.TextFrame.TextRange.Paragraphs(-1, -1).Count
                                                 For k = 1 To sp.TextFrame.TextRange.Paragraphs(j, -1).Lines(-1, -1).Count
                                                     posEnd = sp.TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(-1, -1).Count
@@ -185,13 +185,13 @@ Module COMJSV8_TransPPBook
                                                     ' the first hit.
                                                     cs = Asc(sp.TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(posEnd, 1).Text)
                                                     If cs = 11 Then
-                                                        lin = True
+                                                        bLineBreak = True
                                                         GoTo ShapeWk
                                                     End If
                                                 Next k
                                             Next j
 ShapeWk:
-                                            If lin = True Then
+                                            If bLineBreak = True Then
                                                 ' Walk paragraphs and lines from last to first.
                                                 ' Pasting a translation changes the text's length
                                                 ' and wrapping. Going backwards means the paragraphs
@@ -346,14 +346,14 @@ NextShape_0:
                         ' translate line by line or whole, restore formatting, shrink to fit.
                         ElseIf .HasTextFrame Then
                             If .TextFrame.HasText Then
-                                lin_1 = True
+                                bBlankText = True
                                 For j = 1 To .TextFrame.TextRange.Length            '文字領域が全てスペース？
                                     If Asc(.TextFrame.TextRange.Characters(j, 1).Text) >= 0 And Asc(.TextFrame.TextRange.Characters(j, 1).Text) <= 32 Then
                                     Else
-                                        lin_1 = False
+                                        bBlankText = False
                                     End If
                                 Next j
-                                If lin_1 = False Then                '文字領域がスペースでない？
+                                If bBlankText = False Then                '文字領域がスペースでない？
                                     lines = .TextFrame.TextRange.Lines(-1, -1).Count
                                     paragraphCount = .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                     nParagraphLineCount = paragraphCount
@@ -369,19 +369,19 @@ NextShape_0:
                                         FT_Array(j).Color = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Color.RGB
                                         nParagraphLineWidth(j) = .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth
                                     Next j
-                                    lin = False
+                                    bLineBreak = False
                                     For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                         For k = 1 To .TextFrame.TextRange.Paragraphs(j, -1).Lines(-1, -1).Count
                                             posEnd = .TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(-1, -1).Count
                                             cs = Asc(.TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(posEnd, 1).Text)
                                             If cs = 11 Then
-                                                lin = True
+                                                bLineBreak = True
                                                 GoTo Shape1Wk
                                             End If
                                         Next k
                                     Next j
 Shape1Wk:
-                                    If lin = True Then
+                                    If bLineBreak = True Then
                                         For j = .TextFrame.TextRange.Paragraphs(-1, -1).Count To 1 Step -1
                                             For k = .TextFrame.TextRange.Paragraphs(j, -1).Lines(-1, -1).Count To 1 Step -1
                                                 posEnd = .TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(-1, -1).Count
@@ -485,7 +485,7 @@ Shape1Wk:
                                         'Table
                                         If .HasTextFrame Then
                                             If .TextFrame.HasText Then
-                                                moji = False
+                                                bLangIDCheck = False
                                                 ' &H409 is the Windows language ID for English
                                                 ' (United States). For any other target, a cell is
                                                 ' left alone if any of its characters already
@@ -495,21 +495,21 @@ Shape1Wk:
                                                 If L_Select_LangID(regDataNew.nCJJC_Sel) <> &H409 Then
                                                     For cs = 1 To .TextFrame.TextRange.Characters(-1, -1).Count
                                                         If .TextFrame.TextRange.Characters(cs, -1).LanguageID = L_Select_LangID(regDataNew.nCJJC_Sel) Then
-                                                            moji = True
+                                                            bLangIDCheck = True
                                                         End If
                                                     Next
                                                 End If
                                                 ' Cells not yet in the target language go through
                                                 ' the same steps as text frames.
-                                                If moji = False Then
-                                                    lin_1 = True
+                                                If bLangIDCheck = False Then
+                                                    bBlankText = True
                                                     For j = 1 To .TextFrame.TextRange.Length            '文字領域が全てスペース？
                                                         If Asc(.TextFrame.TextRange.Characters(j, 1).Text) >= 0 And Asc(.TextFrame.TextRange.Characters(j, 1).Text) <= 32 Then
                                                         Else
-                                                            lin_1 = False
+                                                            bBlankText = False
                                                         End If
                                                     Next j
-                                                    If lin_1 = False Then                '文字領域がスペースでない？
+                                                    If bBlankText = False Then                '文字領域がスペースでない？
                                                         lines = .TextFrame.TextRange.Lines(-1, -1).Count
                                                         paragraphCount = .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                                         nParagraphLineCount = paragraphCount
@@ -525,19 +525,19 @@ Shape1Wk:
                                                             FT_Array(j).Color = .TextFrame.TextRange.Paragraphs(j, -1).Characters(1, -1).Font.Color.RGB
                                                             nParagraphLineWidth(j) = .TextFrame.TextRange.Paragraphs(j, -1).BoundWidth
                                                         Next j
-                                                        lin = False
+                                                        bLineBreak = False
                                                         For j = 1 To .TextFrame.TextRange.Paragraphs(-1, -1).Count
                                                             For k = 1 To .TextFrame.TextRange.Paragraphs(j, -1).Lines(-1, -1).Count
                                                                 posEnd = .TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(-1, -1).Count
                                                                 cs = Asc(.TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(posEnd, 1).Text)
                                                                 If cs = 11 Then
-                                                                    lin = True
+                                                                    bLineBreak = True
                                                                     GoTo Shape2Wk
                                                                 End If
                                                             Next k
                                                         Next j
 Shape2Wk:
-                                                        If lin = True Then
+                                                        If bLineBreak = True Then
                                                             For j = .TextFrame.TextRange.Paragraphs(-1, -1).Count To 1 Step -1
                                                                 For k = .TextFrame.TextRange.Paragraphs(j, -1).Lines(-1, -1).Count To 1 Step -1
                                                                     posEnd = .TextFrame.TextRange.Paragraphs(j, -1).Lines(k, -1).Characters(-1, -1).Count
