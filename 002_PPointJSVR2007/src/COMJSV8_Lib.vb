@@ -533,7 +533,7 @@ COM_CATCH_LABEL:
         Dim lngDot As Long
         Dim lngLen As Long
         Dim strFileName As String = ""
-        Dim strExitName As String
+        Dim strExtName As String
         Dim bolRet As Boolean
 
         'ファイルの存在チェック
@@ -550,7 +550,7 @@ COM_CATCH_LABEL:
         Next lngDot
         If lngDot = 1 Then lngDot = lngLen + 1
         ' Keeps the dot: 14 - 10 + 1 = 5 characters gives ".pptx".
-        strExitName = Right(strName, lngLen - lngDot + 1)
+        strExtName = Right(strName, lngLen - lngDot + 1)
 
 
         For lngCnt = 1 To 32767
@@ -560,10 +560,10 @@ COM_CATCH_LABEL:
             strFileName = Left(strName, lngDot - 1) & L_Select_LangExt(nCJ_JCSel) & Format(lngCnt)
 
             If lngDot > 1 Then
-                strFileName = strFileName & strExitName
+                strFileName = strFileName & strExtName
             End If
             '戻り値True:同名ファイルが存在 False:同名ファイルがない
-            bolRet = ExistFile(strPath, strFileName, strExitName)
+            bolRet = ExistFile(strPath, strFileName, strExtName)
             If bolRet = False Then
                 Exit For
             End If
@@ -584,7 +584,7 @@ COM_CATCH_LABEL:
     ''' strName. Any error, such as a missing directory, returns False, which reads as "no such
     ''' file".
     ''' </summary>
-    Public Function ExistFile(ByVal strPath As String, ByVal strName As String, ByVal strExitName As String) As Boolean
+    Public Function ExistFile(ByVal strPath As String, ByVal strName As String, ByVal strExtName As String) As Boolean
         On Error GoTo COM_CATCH_LABEL
         Dim strFileName As String
         Dim strTarget As String
@@ -592,9 +592,9 @@ COM_CATCH_LABEL:
         Dim lngRC As Long
 
         ExistFile = False
-        ' Only names ending in the extension are listed, so strExitName must be the extension of
+        ' Only names ending in the extension are listed, so strExtName must be the extension of
         ' strName.
-        strFilter = "*" & strExitName
+        strFilter = "*" & strExtName
         strTarget = My.Computer.FileSystem.CombinePath(strPath, strName)
         'ファイル取得
 
