@@ -56,8 +56,8 @@ Public Function JSVRSelTrans() As Long
     With oSelection
         ' Embedded or linked OLE objects are not translated, and control falls through to errbis.
         If Not .ShapeRange.Type = Office.MsoShapeType.msoEmbeddedOLEObject And Not .ShapeRange.Type = Office.MsoShapeType.msoLinkedOLEObject Then
-            Dim nCharsCount_sng As Single
-            nCharsCount_sng = .TextRange.Characters.Font.Size
+            Dim sngFontSize As Single
+            sngFontSize = .TextRange.Characters.Font.Size
             If (regDataNew.bSelToClipboard = True) Then     '是翻译到剪贴板,不是翻译选择文本.
 
                 lRet = JSWordKjdllState(w_hWnd, L_Select(regDataNew.nCJJC_Sel), "Set", "ClipTransInvoke", 1)

@@ -726,11 +726,11 @@ OverErr:
         ' 機能： 翻訳設定 
 
         On Error GoTo OverErr
-        Dim inf1 As New COMJSV8EnvDialog
+        Dim infEnvDialog As New COMJSV8EnvDialog
 
 
-        inf1.ShowDialog() ' 翻訳設定ダイアログ呼び出し
-        inf1.Dispose()
+        infEnvDialog.ShowDialog() ' 翻訳設定ダイアログ呼び出し
+        infEnvDialog.Dispose()
 
 OverErr:
     End Sub
