@@ -196,7 +196,7 @@ Module COMJSV8_Lib
     Public L_Select_LangID(10) As Long
 
 
-    Private Const REGENTRY_EXCEL As String = "Software\Quatevel\ExciteOffice\PowerPoint"
+    Private Const REGENTRY_POWERPOINT As String = "Software\Quatevel\ExciteOffice\PowerPoint"
     Private Const REGENTRY_TITLE As String = "Software\Quatevel\ExciteOffice"
     ''' <summary>
     ''' This is the same path as REGENTRY_TITLE. GetTitle reads it from HKEY_LOCAL_MACHINE and
@@ -373,7 +373,7 @@ COM_CATCH_LABEL:
 
         'レジストリ読込み
         ' CREATE_NEW_BOOK
-        bolRet = JL4RegReadString("CREATE_NEW_BOOK", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("CREATE_NEW_BOOK", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If bolRet = False Then
             'レジストリの読込ができなかった
             RegLoad = False
@@ -388,7 +388,7 @@ COM_CATCH_LABEL:
         End If
 
         'レジストリ読込み CREATE_NEW_SHEET
-        bolRet = JL4RegReadString("CREATE_NEW_SHEET", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("CREATE_NEW_SHEET", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If StrComp(strRegValue, "True") = 0 Then
             regDataOld.bCreateSheet = True
         Else
@@ -396,7 +396,7 @@ COM_CATCH_LABEL:
         End If
 
         ' SELECTION_TO_CLIPBOARD
-        bolRet = JL4RegReadString("SELECTION_TO_CLIPBOARD", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("SELECTION_TO_CLIPBOARD", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If StrComp(strRegValue, "True") = 0 Then
             regDataOld.bSelToClipboard = True
         Else
@@ -404,7 +404,7 @@ COM_CATCH_LABEL:
         End If
 
         ' DISPLAY_ALERT
-        bolRet = JL4RegReadString("DISPLAY_ALERT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("DISPLAY_ALERT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If StrComp(strRegValue, "True") = 0 Then
             regDataOld.bDisplayAlert = True
         Else
@@ -412,7 +412,7 @@ COM_CATCH_LABEL:
         End If
 
         ' DISPLAY_COMPLETE_MESSAGE
-        bolRet = JL4RegReadString("DISPLAY_COMPLETE_MESSAGE", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("DISPLAY_COMPLETE_MESSAGE", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If StrComp(strRegValue, "True") = 0 Then
             regDataOld.bDisplayCompleteMessage = True
         Else
@@ -420,20 +420,20 @@ COM_CATCH_LABEL:
         End If
 
         ' CJJC_SELECT
-        bolRet = JL4RegReadString("CJJC_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("CJJC_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         ' Val gives 0 for a missing or non-numeric value, so "2" gives 2 and "" gives 0.
         regDataOld.nCJJC_Sel = Val(strRegValue)
 
         ' BSR_SELECT
-        bolRet = JL4RegReadString("BSR_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("BSR_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         regDataOld.nBSR_Sel = Val(strRegValue)
 
         ' A missing font value replaces the RegInit default with an empty string.
-        bolRet = JL4RegReadString("GBFONT", regDataOld.szGBFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegReadString("B5FONT", regDataOld.szBIG5Font, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegReadString("SJISFONT", regDataOld.szSJISFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegReadString("ENGLISHFONT", regDataOld.szEnglishFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegReadString("KSFONT", regDataOld.szKoreanFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegReadString("GBFONT", regDataOld.szGBFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegReadString("B5FONT", regDataOld.szBIG5Font, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegReadString("SJISFONT", regDataOld.szSJISFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegReadString("ENGLISHFONT", regDataOld.szEnglishFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegReadString("KSFONT", regDataOld.szKoreanFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         RegLoad = True
     End Function
@@ -451,7 +451,7 @@ COM_CATCH_LABEL:
 
         'レジストリ書込み CREATE_NEW_BOOK
         strRegValue = regDataNew.bCreateBook
-        bolRet = JL4RegWriteString("CREATE_NEW_BOOK", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("CREATE_NEW_BOOK", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
         If bolRet = False Then
             RegSave = False
             Exit Function
@@ -459,33 +459,33 @@ COM_CATCH_LABEL:
 
         'レジストリ書込み CREATE_NEW_SHEET
         strRegValue = regDataNew.bCreateSheet
-        bolRet = JL4RegWriteString("CREATE_NEW_SHEET", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("CREATE_NEW_SHEET", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         'レジストリ書込み SELECTION_TO_CLIPBOARD
         strRegValue = regDataNew.bSelToClipboard
-        bolRet = JL4RegWriteString("SELECTION_TO_CLIPBOARD", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("SELECTION_TO_CLIPBOARD", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         'レジストリ書込み DISPLAY_ALERT
         strRegValue = regDataNew.bDisplayAlert
-        bolRet = JL4RegWriteString("DISPLAY_ALERT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("DISPLAY_ALERT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         'レジストリ書込み DISPLAY_COMPLETE_MESSAGE
         strRegValue = regDataNew.bDisplayCompleteMessage
-        bolRet = JL4RegWriteString("DISPLAY_COMPLETE_MESSAGE", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("DISPLAY_COMPLETE_MESSAGE", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         'レジストリ書込み　CJJC_SELECT
         strRegValue = regDataNew.nCJJC_Sel
-        bolRet = JL4RegWriteString("CJJC_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("CJJC_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         'レジストリ書込み BSR_SELECT
         strRegValue = regDataNew.nBSR_Sel
-        bolRet = JL4RegWriteString("BSR_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("BSR_SELECT", strRegValue, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
-        bolRet = JL4RegWriteString("GBFONT", regDataNew.szGBFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegWriteString("B5FONT", regDataNew.szBIG5Font, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegWriteString("SJISFONT", regDataNew.szSJISFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegWriteString("ENGLISHFONT", regDataNew.szEnglishFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
-        bolRet = JL4RegWriteString("KSFONT", regDataNew.szKoreanFont, HKEY_CURRENT_USER, REGENTRY_EXCEL)
+        bolRet = JL4RegWriteString("GBFONT", regDataNew.szGBFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegWriteString("B5FONT", regDataNew.szBIG5Font, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegWriteString("SJISFONT", regDataNew.szSJISFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegWriteString("ENGLISHFONT", regDataNew.szEnglishFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
+        bolRet = JL4RegWriteString("KSFONT", regDataNew.szKoreanFont, HKEY_CURRENT_USER, REGENTRY_POWERPOINT)
 
         RegSave = True
         Exit Function
